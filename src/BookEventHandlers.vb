@@ -69,7 +69,7 @@ Partial Public Class BookEventHandlers
                 Case "comprasenabledforreqcompra"
                     ComprasEnabledForReqCompra(eBookEditForm)
                 Case "monyordeshabilitacontrolesrecibos"
-                    BrararaDisableControlsRecibos(eBookEditForm)
+                    MonyorDisableControlsRecibos(eBookEditForm)
                 Case "memberdeshabilitacontrolesrecibos"
                     MemberDisableControlsRecibos(eBookEditForm)
                 Case "deshabilitagrabarintegrador"

@@ -14,9 +14,9 @@ Partial Public Class xBook
     ''' function always returns False.
     ''' </summary>
     Public Shared Function VillBanqEventoDuracPrecio(ByVal Book As Object, ByVal sender As Object) As Boolean
-        VillBanqDuracionEvento(Book, sender)
-        VillBanqRentaSalon(Book, sender)
-        VillBanqTotales(Book, sender)
+        DuracionEvento(Book, sender)
+        RentaSalon(Book, sender)
+        Totales(Book, sender)
     End Function
 
 #End Region

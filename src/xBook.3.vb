@@ -29,23 +29,23 @@ Partial Public Class xBook
             Case "DuracionEvento" : Resp1 = DuracionEvento(Book, sender)
             Case "RentaSalon" : Resp1 = RentaSalon(Book, sender)
             Case "EventoDuracPrecio" : Resp1 = EventoDuracPrecio(Book, sender)
-            Case "TecmEventoDuracPrecio" : Resp1 = TecmEventoDuracPrecio(Book, sender)
-            Case "CamBanqEventoDuracPrecio" : Resp1 = CamBanqEventoDuracPrecio(Book, sender)
+            Case "TecmEventoDuracPrecio", "DorrariaEventoDuracPrecio" : Resp1 = TecmEventoDuracPrecio(Book, sender)
+            Case "CamBanqEventoDuracPrecio" : Resp1 = EventoDuracPrecio(Book, sender)
             Case "VillBanqEventoDuracPrecio" : Resp1 = VillBanqEventoDuracPrecio(Book, sender)
 
             ' This handler gets only sender and no Book.
             Case "ConvierteAMayusculas" : Resp1 = ConvierteAMayusculas(sender)
 
             Case "Totales" : Resp1 = Totales(Book, sender)
-            Case "Coparmex_NoFacturar" : Resp1 = Coparmex_NoFacturar(Book, sender)
+            Case "Coparmex_NoFacturar", "Aldevia_NoFacturar" : Resp1 = Aldevia_NoFacturar(Book, sender)
 
-            Case "MaxiClean" : Resp1 = MaxiClean(Book, sender)
+            Case "MaxiClean", "ZenreVik" : Resp1 = ZenreVik(Book, sender)
 
                 'Convierte la cantidad con decimales a letras
             Case "TotalAPagarALetra" : Resp1 = TotalAPagarALetra(Book, sender)
             Case "NumeroALetra" : Resp1 = NumeroALetra(Book, sender)
 
-            Case "AutoExpress_ObtenPaisEstadoDePrefactura" : Resp1 = ObtenPaisEstadoDePrefactura(Book, sender)
+            Case "AutoExpress_ObtenPaisEstadoDePrefactura", "NorvoVia_ObtenPaisEstadoDePrefactura" : Resp1 = ObtenPaisEstadoDePrefactura(Book, sender)
 
             Case "ObtenerCuentasReferenciadas" : Resp1 = ObtenerCuentasReferenciadas(Book, sender)
 

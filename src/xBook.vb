@@ -110,7 +110,7 @@ Partial Public Class xBook
                 Response = Inventarios_ValidarNombreArticulo(Book, sender)
 
             Case "Inventarios_ValidarClaveArticulo"
-                Response = Inventarios_ValidarNombreArticulo(Book, sender)
+                Response = Inventarios_ValidarClaveArticulo(Book, sender)
 
             Case "PRUEBA_ObtenerFecha"
                 Response = PRUEBA_ObtenerFecha(Book, sender)

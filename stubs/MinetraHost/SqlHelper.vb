@@ -183,10 +183,6 @@ Namespace LORVAVEX.PROCNASA.DataAccess
 
         <ThreadStatic> Friend Shared Conexion As String
 
-        Shared Sub New()
-            SqliteFunction.RegisterFunction(GetType(FntSaldoCxC))
-        End Sub
-
         Public Overrides Function Invoke(args() As Object) As Object
             Using cn As New SqliteConnection(Conexion)
                 cn.Open()

@@ -13,8 +13,7 @@ Partial Public Class xBook
     Public Shared Function Funcion_Avanzada_(ByVal Book As Object, ByVal sender As Object, ByVal Funcion As String) As Boolean 'Parametros: sender, ByVal Funcion As String
 
         Dim Resp1 As Boolean 'Variable que se recibe de la funcion
-        ' Starts as True, so a name matching no Case, and the two cases whose result is never
-        ' assigned, make the function report success.
+        ' Starts as True, so a name matching no Case makes the function report success.
         Resp1 = True
 
         ' The global configuration is read again on every call, before dispatching, so each
@@ -80,12 +79,9 @@ Partial Public Class xBook
             Case "GSM_ContratosRentas_CalculaImporte" : Resp1 = GSM_ContratosRentas_CalculaImporte(Book, sender)
             Case "GSM_VentasRentaVariable_PeriodoMoneda" : Resp1 = GSM_VentasRentaVariable_PeriodoMoneda(Book, sender)
 
-            ' No result is captured here, so this function always returns True.
-            Case "Habilitar_Deshabilitar_Campos" : HabilitarDeshabilitarCampos(Book, sender)
+            Case "Habilitar_Deshabilitar_Campos" : Resp1 = HabilitarDeshabilitarCampos(Book, sender)
 
-            ' Like the case above, the outcome is not taken into Resp1, so the caller always gets
-            ' True.
-            Case "Regex" : Regex_(sender)
+            Case "Regex" : Resp1 = Regex_(sender)
 
         End Select
 

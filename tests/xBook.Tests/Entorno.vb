@@ -1,0 +1,43 @@
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
+Imports LORVAVEX.PROCNASA.DataAccess
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>What the host does around a job: a database made from db/schema.sql plus the test's
+''' rows, the document open in the host's form, and the dialogs answered.</summary>
+Public Module Entorno
+
+    Public Function NuevaBase(ParamArray sentencias As String()) As String
+        Dim archivo = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString & ".db")
+        Dim cadena = $"Data Source={archivo};Version=3"
+        With LORVAVEX.PROCNASA.GLOBAL.CONFIG
+            .SystemConnectionString = cadena : .CONN_STRING_BOOK = cadena : .EstuderConnectionString = cadena
+        End With
+        SqlHelper.ExecuteNonQuery(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema.sql")), cadena)
+        For Each s In sentencias
+            SqlHelper.ExecuteNonQuery(s, cadena)
+        Next
+        Return cadena
+    End Function
+
+    Public Function Abrir(libro As String, numDoc As Integer, ParamArray campos As String()) As BookEditForm
+        Dim forma = BookEditForm.Abrir(libro, numDoc)
+        For Each c In campos
+            forma.objDocumentUI.WriteinHeaderField(c.Split("="c)(0), c.Substring(c.IndexOf("="c) + 1))
+        Next
+        Return forma
+    End Function
+
+    ''' <summary>Runs the call with the dialogs answered; gives its result and the dialogs' texts.</summary>
+    Public Function Ejecutar(llamada As Func(Of Boolean), ParamArray respuestas As String()) As Tuple(Of Boolean, List(Of String))
+        Using c As New Contestador(respuestas)
+            Dim r = llamada()
+            Return Tuple.Create(r, c.Dialogos)
+        End Using
+    End Function
+
+    Public Function Campo(forma As BookEditForm, nombre As String) As CTRL_BASE
+        Return forma.objDocumentUI.Campo(nombre)
+    End Function
+
+End Module

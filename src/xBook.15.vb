@@ -85,7 +85,7 @@ Partial Public Class xBook
                                             Dim dblExistencia As Double = SqlHelper.ExecuteScalar(StrSQL, [GLOBAL].CONFIG.SystemConnectionString)
                                             If Math.Round(CDbl(dgv.CurrentRow.Cells("Cantidad").Value), 4) > Math.Round((dblExistencia + DblExistaReFacturas), 4) Then
                                                 MsgBox($"Solo puede dar salida a {Math.Round(dblExistencia + DblExistaReFacturas, 4)} unidades.")
-                                                dgv.CurrentRow.Cells("Cantidad").Value = dblExistencia
+                                                dgv.CurrentRow.Cells("Cantidad").Value = dblExistencia + DblExistaReFacturas
                                                 Return False
                                             Else
                                                 Return True

@@ -249,7 +249,7 @@ Partial Public Class xBook
         Else 'si es un documneto existente
 
             'revisar si el estatus dle documento es diferente al del registr que está en la BD
-            dtDocumento = SqlHelper.ExecuteDatatable(String.Format("select Estatus from INV_DocumentoGeneralENC where NUM_DOC>0 and NUM_DOC='{0}' and Factura ='{1}';", _idDocumento), [GLOBAL].CONFIG.SystemConnectionString)
+            dtDocumento = SqlHelper.ExecuteDatatable(String.Format("select Estatus from INV_DocumentoGeneralENC where NUM_DOC>0 and NUM_DOC='{0}' and Factura ='{1}';", _idDocumento, ClientForm.objDocumentUI.GetFieldValue("Factura").ToString.Replace("'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
             ' The prompt appears only when a stored status exists, is not null and differs from
             ' the one on screen.
             If Not dtDocumento Is Nothing AndAlso dtDocumento.Rows.Count > 0 AndAlso Not IsDBNull(dtDocumento.Rows(0)(0)) _
@@ -268,6 +268,7 @@ Partial Public Class xBook
             End If
 
         End If
+        Return True
 
     End Function
 

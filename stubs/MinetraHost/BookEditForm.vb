@@ -304,7 +304,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
         Inherits Form
 
         Public ReadOnly tbcEncabezado As New TabControl With {.Dock = DockStyle.Top, .Height = 300}
-        Public ReadOnly dgvdetail As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False}
+        Public ReadOnly dgvdetail As New DataGridView With {.Dock = DockStyle.Fill}
         Public ReadOnly txtNumDoc As New TextBox With {.Dock = DockStyle.Top}
         Public ReadOnly SaveBarButtonItem As New BarButtonItem
         Public ReadOnly DeleteDocumentBarButtonItem As New BarButtonItem
@@ -339,8 +339,9 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
             Dim doc As New CLS_Book_Document(info)
             doc.SetNumDocto(numDoc)
             If numDoc = 0 Then
-                doc.dtEnc.Rows.Add(doc.dtEnc.NewRow)
-                doc.dtEnc.Rows(0)("NUM_DOC") = 0
+                Dim nuevo = doc.dtEnc.NewRow
+                nuevo("CVE_ENC") = 0 : nuevo("CVE_BLOQ") = info.Id : nuevo("NUM_DOC") = 0
+                doc.dtEnc.Rows.Add(nuevo)
             ElseIf doc.dtEnc.Rows.Count = 0 Then
                 Throw New ArgumentException($"No existe el documento {numDoc} del book {libro}")
             End If
@@ -408,7 +409,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
             For Each col As DataGridViewColumn In dgvdetail.Columns
                 e($"dgvdetail.{col.Name} (visible)") = col.Visible.ToString
                 e($"dgvdetail.{col.Name} (solo lectura)") = col.ReadOnly.ToString
-                For Each r As DataGridViewRow In dgvdetail.Rows
+                For Each r As DataGridViewRow In dgvdetail.Rows.Cast(Of DataGridViewRow).Where(Function(x) Not x.IsNewRow)
                     e($"dgvdetail[{r.Index}].{col.Name}") = Convert.ToString(r.Cells(col.Index).Value)
                 Next
             Next

@@ -17,9 +17,10 @@ CREATE TABLE INV_Config_GeneralENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_D
   TopeDePrecios VARCHAR(1), PorcTolerancia DECIMAL(18,2));
 CREATE TABLE INV_TipoDocumentoENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, TipodeDocumento INT, Descripcion VARCHAR(100), EntradaSalida VARCHAR(1));
 CREATE TABLE eProduct (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, Clave VARCHAR(30), Descripcion VARCHAR(100), Exis_TeorU DECIMAL(18,4),
-  Exis_TeorC DECIMAL(18,4), Ult_Prec DECIMAL(18,4), Impuesto DECIMAL(18,2), IEPS DECIMAL(18,2), PrecioMinimo DECIMAL(18,4), PrecioMaximo DECIMAL(18,4));
+  Exis_TeorC DECIMAL(18,4), Ult_Prec DECIMAL(18,4), Impuesto DECIMAL(18,2), IEPS DECIMAL(18,2), PrecioMinimo DECIMAL(18,4), PrecioMaximo DECIMAL(18,4),
+  CantidadMinima DECIMAL(18,4), CantidadMaxima DECIMAL(18,4));
 CREATE TABLE INV_DocumentoGeneralENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, Id INT, Documento INT, TipodeDocumento INT, Estatus VARCHAR(1),
-  ClaveProveedor VARCHAR(30), NombreProveedor VARCHAR(100), Factura VARCHAR(30), OrdendeCompra VARCHAR(30), DocumentoEntrad VARCHAR(20),
+  ClaveProveedor VARCHAR(30), NombreProveedor VARCHAR(100), Factura VARCHAR(30), OrdendeCompra VARCHAR(30), Observaciones1 VARCHAR(250), DocumentoEntrad VARCHAR(20),
   DocDevolucion VARCHAR(20), ClaveDepartamen VARCHAR(30), NombreDepartame VARCHAR(100), TipoDescuento VARCHAR(1), Descuento DECIMAL(18,4),
   TipodeIVA VARCHAR(1), PorImpuestos DECIMAL(18,2), TotalSubTotal DECIMAL(18,5), TotalDescuentos DECIMAL(18,5), TotalImpuestos DECIMAL(18,5),
   TotalGeneral DECIMAL(18,5), IEPS DECIMAL(18,5), RetIVA DECIMAL(18,5), RetISR DECIMAL(18,5), RetFlete DECIMAL(18,5), RetIVAxArren DECIMAL(18,5),
@@ -34,9 +35,17 @@ CREATE TABLE INV_InventarioFisicoDET (CVE_ENC INT, NUM_DOC INT, IDDET INT, Artic
   PrecioPromedio DECIMAL(18,5), Diferencia DECIMAL(18,5));
 CREATE TABLE COM_Config_GeneralENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, ID_OC INT, ID_REQ INT, ID_RC INT, ID_OCS INT, ID_OCF INT, ID_OCD INT,
   TopeDePrecios VARCHAR(1), PorcTolerancia DECIMAL(18,2));
-CREATE TABLE COM_DocumentoGeneralENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, TipodeDocumento INT, OrdendeCompra VARCHAR(30), Estatus VARCHAR(1),
-  FueFaltante VARCHAR(1), ProcesadaOC VARCHAR(1));
-CREATE TABLE COM_DocumentoGeneralDET (CVE_ENC INT, NUM_DOC INT, IDDET INT, Codigo VARCHAR(30), Cantidad DECIMAL(18,4), CantFaltante DECIMAL(18,4));
+CREATE TABLE COM_DocumentoGeneralENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, Documento INT, TipodeDocumento INT, DoctoOrigen VARCHAR(10),
+  OrdendeCompra VARCHAR(30), Estatus VARCHAR(2), FueFaltante VARCHAR(1), ProcesadaOC VARCHAR(1), Autorizada VARCHAR(1), ClaveProveedor VARCHAR(30),
+  NombreProveedor VARCHAR(100), ClaveDepartamen VARCHAR(30), Observaciones1 VARCHAR(250), TipoDescuento VARCHAR(1), Descuento DECIMAL(18,4),
+  TipodeIVA VARCHAR(1), PorcTotalIVA DECIMAL(18,2), TotalSubTotal DECIMAL(18,5), TotalDescuentos DECIMAL(18,5), TotalIVA DECIMAL(18,5),
+  TotalGeneral DECIMAL(18,5), IEPS DECIMAL(18,5), RetIVA DECIMAL(18,5), RetISR DECIMAL(18,5), RetFlete DECIMAL(18,5), RetIVAxArren DECIMAL(18,5),
+  RetISRxArren DECIMAL(18,5), GranTotal DECIMAL(18,5));
+CREATE TABLE COM_DocumentoGeneralDET (CVE_ENC INT, NUM_DOC INT, IDDET INT, Codigo VARCHAR(30), Descripcion VARCHAR(100), Cantidad DECIMAL(18,4),
+  PrecioUnitario DECIMAL(18,5), SubTotal DECIMAL(18,5), PorcIVA DECIMAL(18,2), PorcIEPS DECIMAL(18,2), ValorIVA DECIMAL(18,5), ValorIEPS DECIMAL(18,5),
+  CantFaltante DECIMAL(18,4), CantAutCompra DECIMAL(18,4), CantAutorizada DECIMAL(18,4), CantSurtir DECIMAL(18,4), CantCompra DECIMAL(18,4),
+  CantReqAlmacen DECIMAL(18,4), CantReqCompra DECIMAL(18,4), CantSalidas DECIMAL(18,4), Existencia DECIMAL(18,4), Minimo DECIMAL(18,4),
+  Maximo DECIMAL(18,4), FolioProveedor INT, Autorizado BIT, docProveedor VARCHAR(30));
 INSERT INTO DBCONF_BLOQ VALUES (2, 'INV_Config_General', 'A', 1, 1);
 INSERT INTO DBMAESTRA VALUES (2, 2, 2, 'INV_Config_GeneralENC', NULL);
 INSERT INTO DBCONF_BLOQ VALUES (3, 'INV_TipoDocumento', 'A', 1, 1);
@@ -53,3 +62,14 @@ INSERT INTO DBCONF_BLOQ VALUES (8, 'COM_Config_General', 'A', 1, 1);
 INSERT INTO DBMAESTRA VALUES (8, 8, 8, 'COM_Config_GeneralENC', NULL);
 INSERT INTO DBCONF_BLOQ VALUES (9, 'COM_DocumentoGeneral', 'A', 1, 1);
 INSERT INTO DBMAESTRA VALUES (9, 9, 9, 'COM_DocumentoGeneralENC', 'COM_DocumentoGeneralDET');
+
+-- G3 Compras
+CREATE TABLE COM_TipoDocumentoENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, TipoDeDocumento INT, Descripcion VARCHAR(100));
+CREATE TABLE COM_ListaPreciosENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, ClaveArticulo VARCHAR(30), ClaveProveedor VARCHAR(30), PrecioArticulo DECIMAL(18,5));
+CREATE TABLE dbEnc12 (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, RFC VARCHAR(20), Nombre VARCHAR(100), PorcIVA DECIMAL(18,2));
+INSERT INTO DBCONF_BLOQ VALUES (10, 'COM_TipoDocumento', 'A', 1, 1);
+INSERT INTO DBMAESTRA VALUES (10, 10, 10, 'COM_TipoDocumentoENC', NULL);
+INSERT INTO DBCONF_BLOQ VALUES (11, 'COM_ListaPrecios', 'A', 1, 1);
+INSERT INTO DBMAESTRA VALUES (11, 11, 11, 'COM_ListaPreciosENC', NULL);
+INSERT INTO DBCONF_BLOQ VALUES (12, 'eSupplier', 'A', 1, 1);
+INSERT INTO DBMAESTRA VALUES (12, 12, 12, 'dbEnc12', NULL);

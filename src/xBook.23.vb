@@ -68,7 +68,7 @@ Partial Public Class xBook
             Dim ClaveProveedor As String = ClientForm.objDocumentUI.GetFieldValue("ClaveProveedor").ToString.Trim
             If ClaveProveedor = String.Empty Then Return True
             Dim Tabla As String = CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName("eSupplier")
-            Dim PorcIVA = SqlHelper.ExecuteScalar("SELECT PorcIVA FROM " & Tabla & " WHERE Clave = @Clave AND NUM_DOC > 0", CONFIG.SystemConnectionString, New SqlParameter("@Clave", ClaveProveedor))
+            Dim PorcIVA = SqlHelper.ExecuteScalar("SELECT PorcIVA FROM " & Tabla & " WHERE RFC = @RFC AND NUM_DOC > 0", CONFIG.SystemConnectionString, New SqlParameter("@RFC", ClaveProveedor))
             If PorcIVA Is Nothing Then
                 MessageBox.Show("No existe el proveedor " & ClaveProveedor, "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return False

@@ -269,7 +269,7 @@ Public Class InventariosTests
 
     <Fact>
     Public Sub Entrada_con_orden_de_compra_afecta_la_orden()
-        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO COM_DocumentoGeneralENC VALUES (1,9,1,1,'500','N',NULL,NULL)", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO COM_DocumentoGeneralENC (CVE_ENC,CVE_BLOQ,NUM_DOC,TipodeDocumento,OrdendeCompra,Estatus) VALUES (1,9,1,1,'500','N')", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
         Dim forma = Abrir("INV_DocumentoGeneral", 0, "OrdendeCompra=500")
         Assert.True(BookEventHandlers.ExecuteHandler(forma, "inventariosafectaordencompra", "", ""))
         Dim orden = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT Estatus, ProcesadaOC FROM COM_DocumentoGeneralENC", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString).Rows(0)

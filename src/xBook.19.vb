@@ -137,11 +137,9 @@ Partial Public Class xBook
     Public Shared Function EventoDuracPrecio(ByVal Book As Object, ByVal sender As Object) As Boolean
 
 
-        ' These three run in this order. Their results are not checked, so each runs even if an
-        ' earlier one fails.
-        DuracionEvento(Book, sender)
-        RentaSalon(Book, sender)
-        Totales(Book, sender)
+        ' These three run in this order, each even if an earlier one fails (And evaluates both
+        ' sides); the result is True only when all three succeed.
+        Return DuracionEvento(Book, sender) And RentaSalon(Book, sender) And Totales(Book, sender)
 
 
     End Function

@@ -10,13 +10,11 @@ Partial Public Class xBook
 #Region "08. BANQUETES"
 
     ''' <summary>
-    ''' The three steps run in this order on every call. The result is never assigned, so the
-    ''' function always returns False.
+    ''' The three steps run in this order on every call; the result is True only when all three
+    ''' succeed.
     ''' </summary>
     Public Shared Function VillBanqEventoDuracPrecio(ByVal Book As Object, ByVal sender As Object) As Boolean
-        DuracionEvento(Book, sender)
-        RentaSalon(Book, sender)
-        Totales(Book, sender)
+        Return DuracionEvento(Book, sender) And RentaSalon(Book, sender) And Totales(Book, sender)
     End Function
 
 #End Region

@@ -68,7 +68,20 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
         End Property
 
         ''' <summary>The value GetFieldValue gives: the editor's text, a Date or a Boolean.</summary>
-        Public MustOverride Property Valor As Object
+        Public Overridable Property Valor As Object
+            Get
+                Return Editor.Text
+            End Get
+            Set(value As Object)
+                CType(Editor, TextEdit).EditValue = value
+            End Set
+        End Property
+
+        ''' <summary>A field whose editor is a text box.</summary>
+        Protected Sub IniciarTexto(fila As DataRow, campo As String, etiqueta As String)
+            Iniciar(fila, campo, New TextEdit, etiqueta)
+            AddHandler Editor.TextChanged, Sub() Guardar(Editor.Text)
+        End Sub
 
         Protected Sub Iniciar(fila As DataRow, campo As String, control As Control, etiqueta As String)
             Name = campo : Field.FieldName = campo : Tag = etiqueta : Editor = control
@@ -102,34 +115,15 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
 
     Public Class CTRL_TEXTO
         Inherits CTRL_BASE
-        Public ReadOnly txtField As New TextEdit
-
         Public Sub New(fila As DataRow, campo As String)
-            Iniciar(fila, campo, txtField, "TEXTO")
-            AddHandler txtField.TextChanged, Sub() Guardar(txtField.Text)
+            IniciarTexto(fila, campo, "TEXTO")
         End Sub
-
-        Public ReadOnly Property Textbox As TextBox
-            Get
-                Return txtField
-            End Get
-        End Property
-
-        Public Overrides Property Valor As Object
-            Get
-                Return txtField.Text
-            End Get
-            Set(value As Object)
-                txtField.EditValue = value
-            End Set
-        End Property
     End Class
 
     Public Class CTRL_NUMERO
-        Inherits CTRL_TEXTO
+        Inherits CTRL_BASE
         Public Sub New(fila As DataRow, campo As String)
-            MyBase.New(fila, campo)
-            Tag = "NUMERO"
+            IniciarTexto(fila, campo, "NUMERO")
         End Sub
     End Class
 

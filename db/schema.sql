@@ -18,7 +18,7 @@ CREATE TABLE INV_Config_GeneralENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_D
 CREATE TABLE INV_TipoDocumentoENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, TipodeDocumento INT, Descripcion VARCHAR(100), EntradaSalida VARCHAR(1));
 CREATE TABLE eProduct (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, Clave VARCHAR(30), Descripcion VARCHAR(100), Exis_TeorU DECIMAL(18,4),
   Exis_TeorC DECIMAL(18,4), Ult_Prec DECIMAL(18,4), Impuesto DECIMAL(18,2), IEPS DECIMAL(18,2), PrecioMinimo DECIMAL(18,4), PrecioMaximo DECIMAL(18,4),
-  CantidadMinima DECIMAL(18,4), CantidadMaxima DECIMAL(18,4));
+  CantidadMinima DECIMAL(18,4), CantidadMaxima DECIMAL(18,4), ValorUnitario DECIMAL(18,4), PrecioDeVenta2 DECIMAL(18,4), PrecioDeVenta3 DECIMAL(18,4));
 CREATE TABLE INV_DocumentoGeneralENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, Id INT, Documento INT, TipodeDocumento INT, Estatus VARCHAR(1),
   ClaveProveedor VARCHAR(30), NombreProveedor VARCHAR(100), Factura VARCHAR(30), OrdendeCompra VARCHAR(30), Observaciones1 VARCHAR(250), DocumentoEntrad VARCHAR(20),
   DocDevolucion VARCHAR(20), ClaveDepartamen VARCHAR(30), NombreDepartame VARCHAR(100), TipoDescuento VARCHAR(1), Descuento DECIMAL(18,4),
@@ -118,3 +118,35 @@ INSERT INTO DBCONF_BLOQ VALUES (29, 'BANQ_EventoEquipo', 'A', 1, 1);
 INSERT INTO DBMAESTRA VALUES (29, 29, 29, 'BANQ_EventoEquipoENC', NULL);
 INSERT INTO DBCONF_BLOQ VALUES (30, 'BANQ_Estacionamiento', 'A', 1, 1);
 INSERT INTO DBMAESTRA VALUES (30, 30, 30, 'BANQ_EstacionamientoENC', NULL);
+
+-- G5 Clínica y Ecuador
+CREATE TABLE CLI_PacientesENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, TipoIdentificacion VARCHAR(2), RUC VARCHAR(13), Cedula VARCHAR(10),
+  Pasaporte VARCHAR(20), nomCompleto VARCHAR(150), fhaNacimiento DATETIME, Edad INT, sexo VARCHAR(1), domicilio VARCHAR(250), instruccion VARCHAR(50),
+  lugarNacimiento VARCHAR(100), estadoCivil VARCHAR(30), profesion VARCHAR(100), dependiente VARCHAR(1), idAfiliado VARCHAR(20),
+  NombreAfiliado VARCHAR(150), IdBeneficiario VARCHAR(20), NombreBeneficia VARCHAR(150));
+CREATE TABLE dbEnc334 (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, IdProveedor VARCHAR(20), NumFactura VARCHAR(20), FechaFactura DATETIME,
+  FolioIni INT, FolioFin INT, caducidadIni DATETIME, caducidadFin DATETIME, FolioRetencion VARCHAR(20), AdjuntarXML VARCHAR(250),
+  AutorizacionSRI VARCHAR(60), FolioPoliza VARCHAR(20), TotalFactura DECIMAL(18,2), TipoComprobante VARCHAR(2), Serie VARCHAR(10),
+  AutorizacionManual VARCHAR(60), SerieManual VARCHAR(10), AutImpresorManual VARCHAR(60), VigenciaDe DATETIME, VigenciaHasta DATETIME,
+  FolioInicial VARCHAR(20), FolioFinal VARCHAR(20), FolioActual VARCHAR(20));
+CREATE TABLE ECFACTURA (NUM_DOC INT, CodigoEstablecimiento INT, CodigoPuntoEmision INT, Folio INT, TOT_Importe DECIMAL(18,2), ISGENERATED BIT, AMBIENTE INT);
+CREATE TABLE dbEnc157 (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, CuentaPaciente VARCHAR(30), ListaDePrecios VARCHAR(1));
+CREATE TABLE ePolizaENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, ListaDePrecios VARCHAR(1), CveBusqueda1 VARCHAR(30), CveBusqueda2 VARCHAR(30));
+CREATE TABLE ePoliza (CVE_ENC INT, NUM_DOC INT, IDDET INT, CveCtaContable VARCHAR(30), CveDepartamento VARCHAR(30), NumReferencia VARCHAR(30),
+  FechaDocumento DATETIME, FechaPoliza DATETIME, Cargo DECIMAL(18,2), Credito DECIMAL(18,2), ReferenciaMovto VARCHAR(100), NumPoliza INT,
+  CveFlujo VARCHAR(10), idProducto VARCHAR(20), Precio DECIMAL(18,4));
+CREATE TABLE ecFacturasManualesENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, AutorizacionSRI VARCHAR(60), Serie VARCHAR(10),
+  AutorizacinImpr VARCHAR(60), VigenciaDe DATETIME, VigenciaHasta DATETIME, FolioInicial VARCHAR(20), FolioFinal VARCHAR(20));
+CREATE TABLE ecFact_FoliosENC (CVE_ENC INT PRIMARY KEY, CVE_BLOQ INT, NUM_DOC INT, OperationType VARCHAR(2), Series VARCHAR(10), NextFolio VARCHAR(20));
+INSERT INTO DBCONF_BLOQ VALUES (40, 'CLI_Pacientes', 'A', 1, 0);
+INSERT INTO DBMAESTRA VALUES (40, 40, 40, 'CLI_PacientesENC', NULL);
+INSERT INTO DBCONF_BLOQ VALUES (334, 'CXP_FacturasProveedor', 'A', 1, 0);
+INSERT INTO DBMAESTRA VALUES (334, 334, 334, 'dbEnc334', NULL);
+INSERT INTO DBCONF_BLOQ VALUES (157, 'CLI_CuentasPacientes', 'A', 1, 0);
+INSERT INTO DBMAESTRA VALUES (157, 157, 157, 'dbEnc157', NULL);
+INSERT INTO DBCONF_BLOQ VALUES (41, 'ePoliza', 'A', 1, 0);
+INSERT INTO DBMAESTRA VALUES (41, 41, 41, 'ePolizaENC', 'ePoliza');
+INSERT INTO DBCONF_BLOQ VALUES (42, 'ecFacturasManuales', 'A', 1, 1);
+INSERT INTO DBMAESTRA VALUES (42, 42, 42, 'ecFacturasManualesENC', NULL);
+INSERT INTO DBCONF_BLOQ VALUES (43, 'ecFact_Folios', 'A', 1, 1);
+INSERT INTO DBMAESTRA VALUES (43, 43, 43, 'ecFact_FoliosENC', NULL);

@@ -323,7 +323,7 @@ Partial Public Class xBook
             '---------2022-11-02 Agregan validación Facturas Proveedores (153)
             If Book.objDocumentUI IsNot Nothing Then
                 Dim NumFactura As String = Book.objDocumentUI.GetFieldValue("NumFactura").ToString.Trim
-                Dim FechaFactura As Date = Book.objDocumentUI.GetFieldValue("FechaFactura").ToString.Trim
+                Dim FechaFactura As String = Book.objDocumentUI.GetFieldValue("FechaFactura").ToString.Trim
                 If NumFactura <> "" And Not String.IsNullOrEmpty(FechaFactura) Then
                     Dim FolioIni As Integer = Book.objDocumentUI.GetFieldValue("FolioIni").ToString.Trim
                     Dim FolioFin As Integer = Book.objDocumentUI.GetFieldValue("FolioFin").ToString.Trim

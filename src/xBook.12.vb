@@ -62,7 +62,7 @@ Partial Public Class xBook
                 Book.objDocumentUI.WriteinHeaderField("fhaNacimiento", cC.FechaNacimiento)
                 ' Any value other than "HOMBRE", including an empty one, becomes "F".
                 Book.objDocumentUI.WriteinHeaderField("sexo", IIf(cC.Sexo = "HOMBRE", "M", "F"))
-                Book.objDocumentUI.WriteinHeaderField("domicilio ", cC.Calle + " " + cC.NumeroCasa + " " + cC.Domicilio)
+                Book.objDocumentUI.WriteinHeaderField("domicilio", cC.Calle + " " + cC.NumeroCasa + " " + cC.Domicilio)
                 Book.objDocumentUI.WriteinHeaderField("instruccion", cC.Instruccion)
                 Book.objDocumentUI.WriteinHeaderField("lugarNacimiento", cC.LugarNacimiento)
                 Book.objDocumentUI.WriteinHeaderField("estadoCivil", cC.EstadoCivil)

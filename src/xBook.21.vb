@@ -304,7 +304,7 @@ Partial Public Class xBook
                 End If
 
             End If
-
+            retVal = True
         Catch ex As Exception
             MessageBox.Show(String.Format("Clinica_ListaDePrecio: {0}", ex.Message))
         End Try

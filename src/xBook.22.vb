@@ -99,6 +99,7 @@ Partial Public Class xBook
                     obook = Nothing
                 End If
             End If
+            Return True
         Catch ex As Exception
             ' Errors are shown with the function name and not rethrown, so the editor keeps
             ' running.

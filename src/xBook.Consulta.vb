@@ -78,6 +78,7 @@ Partial Public Class xBook
 
             End If
 
+            Return True
         Catch ex As Exception
 
             MessageBox.Show(String.Format("Clinica_ListaDePrecio_Polizas: {0}", ex.Message))
@@ -123,6 +124,7 @@ Partial Public Class xBook
 
             End If
 
+            Return True
         Catch ex As Exception
 
             MessageBox.Show(String.Format("Clinica_PolizasPacientes_CampoEncabezado_ListaDePrecio: {0}", ex.Message))
@@ -155,6 +157,7 @@ Partial Public Class xBook
 
             End If
 
+            Return True
         Catch ex As Exception
 
             MessageBox.Show(String.Format("Clinica_DependienteBeneficiario: {0}", ex.Message))
@@ -175,13 +178,16 @@ Partial Public Class xBook
 
                 ' DateDiff with "m" counts calendar month boundaries crossed, and the result
                 ' is then truncated to whole years. For example, born 1990-03-15 and checked
-                ' on 2024-09-20 gives 414 months, 34.5, and so 34.
+                ' on 2024-09-20 gives 414 months, 34.5, and so 34. In the birthday month,
+                ' before the birthday, that count is a year ahead and is taken back.
                 Edad = CInt(Math.Truncate(DateDiff("m", FechaNac, System.DateTime.Now) / 12))
+                If FechaNac.AddYears(Edad) > System.DateTime.Now Then Edad -= 1
 
                 Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.WriteinHeaderField("Edad", Edad)
 
             End If
 
+            Return True
         Catch ex As Exception
 
             MessageBox.Show(String.Format("Clinica_CalcularEdad: {0}", ex.Message))
@@ -222,6 +228,7 @@ Partial Public Class xBook
 
             End If
 
+            Return True
         Catch ex As Exception
 
             MessageBox.Show(String.Format("Clinica_SINF_ExtraerNumAutorizacionXML: {0}", ex.Message))
@@ -250,6 +257,7 @@ Partial Public Class xBook
 
             End If
 
+            Return True
         Catch ex As Exception
             MessageBox.Show(String.Format("Clinica_AccesoDirectoPoliza: {0}", ex.Message))
         End Try
@@ -316,6 +324,7 @@ Partial Public Class xBook
                 End If
 
             End If
+            Return True
         Catch ex As Exception
             MessageBox.Show(String.Format("Clinica_cxcRetencion_DatosFactura: {0}", ex.Message))
         End Try

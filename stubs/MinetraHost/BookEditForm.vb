@@ -130,15 +130,17 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
     Public Class CTRL_FECHA
         Inherits CTRL_BASE
         Public ReadOnly dtpField As New System.Windows.Forms.DateTimePicker With {.Format = DateTimePickerFormat.Custom, .CustomFormat = "dd/MM/yyyy HH:mm:ss"}
+        ''' <summary>No date captured: GetFieldValue gives "".</summary>
+        Private _vacia As Boolean = True
 
         Public Sub New(fila As DataRow, campo As String)
             Iniciar(fila, campo, New TextEdit, "FECHA")
             Controls.Add(dtpField) : dtpField.Dock = DockStyle.Right
             AddHandler dtpField.ValueChanged, Sub()
+                                                  _vacia = False
                                                   Editor.Text = dtpField.Value.ToString(dtpField.CustomFormat)
                                                   Guardar(dtpField.Value)
                                               End Sub
-            Editor.Text = dtpField.Value.ToString(dtpField.CustomFormat)
         End Sub
 
         Public ReadOnly Property DateTimePicker As System.Windows.Forms.DateTimePicker
@@ -149,10 +151,15 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
 
         Public Overrides Property Valor As Object
             Get
-                Return dtpField.Value
+                Return If(_vacia, CObj(""), dtpField.Value)
             End Get
             Set(value As Object)
-                dtpField.Value = CDate(value)
+                If value Is Nothing OrElse IsDBNull(value) OrElse value.ToString = "" OrElse CDate(value) < System.Windows.Forms.DateTimePicker.MinimumDateTime Then
+                    _vacia = True : Editor.Text = "" : Guardar(Nothing)
+                Else
+                    dtpField.Value = CDate(value)
+                    _vacia = False : Editor.Text = dtpField.Value.ToString(dtpField.CustomFormat)
+                End If
             End Set
         End Property
     End Class

@@ -23,8 +23,8 @@ Partial Public Class xBook
 #Region "FUNCIONES"
 
     ''' <summary>
-    ''' Returns False on every path because the result is never assigned. Errors are shown in a
-    ''' message box and not rethrown.
+    ''' Returns True once the prefacture's data is handled, False after an error. Errors are shown
+    ''' in a message box and not rethrown.
     ''' </summary>
     Public Shared Function ObtenPaisEstadoDePrefactura(ByVal Book As Object, ByVal Sender As Object) As Boolean
         Try
@@ -52,6 +52,7 @@ Partial Public Class xBook
                     End If
                 End If
             End If
+            Return True
         Catch ex As Exception
             MessageBox.Show($"ObtePaisEstadoDePrefactura: {ex.Message}")
         End Try
@@ -75,6 +76,7 @@ Partial Public Class xBook
                     End If
                 End If
             End If
+            Return True
         Catch ex As Exception
             MessageBox.Show($"ObtenerCuentasReferenciadas: {ex.Message}")
         End Try
@@ -140,6 +142,7 @@ Partial Public Class xBook
                 End If
             End If
 
+            Return True
         Catch ex As Exception
             MessageBox.Show($"Error en GetProjectOrderDescription: {ex.Message}")
         End Try
@@ -206,6 +209,7 @@ Partial Public Class xBook
                 ' numeric account.
                 MessageBox.Show("Favor de capturar una Cuenta Contable para poder ver sus Movimientos.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
+            Return True
         Catch ex As Exception
             MessageBox.Show($"cxcObtenerFacturasDelCliente: {ex.Message}")
         End Try

@@ -13,7 +13,7 @@ Partial Public Class xBook
     ''' Sets the header's mandatory and read-only flags and the department from the ledger
     ''' account in the detail's "cveCtaContable". It does nothing when the account is empty or
     ''' has no row with num_Doc &gt; 0. Errors are shown in a message box and never rethrown;
-    ''' retVal is never set, so the result is False.
+    ''' the result is True once the account has been handled, False after an error.
     ''' </summary>
     Private Shared Function SINF_CategoriaCuenta(ByVal Book As Object, ByVal Sender As Object) As Boolean
         Dim retVal As Boolean
@@ -119,6 +119,7 @@ Partial Public Class xBook
             End If
 
 
+            retVal = True
         Catch ex As Exception
             MessageBox.Show(String.Format("SINF_CategoriaCuenta: {0}", ex.Message))
         End Try
@@ -145,6 +146,7 @@ Partial Public Class xBook
                 Book.HeaderDetail_Editor.objDocumentUI_Enc.WriteinHeaderField("CveBusqueda2", cveCtaContable)
             End If
 
+            retVal = True
         Catch ex As Exception
             MessageBox.Show(String.Format("SINF_CveBusqueda2: {0}", ex.Message))
         End Try

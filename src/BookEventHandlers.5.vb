@@ -71,6 +71,7 @@ Partial Public Class BookEventHandlers
                 End If
             End With
 
+            Return True
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try

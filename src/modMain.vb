@@ -21,6 +21,7 @@ Partial Public Class xBook
                     SheetUserControl.objDocumentUI.WriteinHeaderField("MonedaDeVentas", Moneda)
                 End If
             End If
+            Return True
         Catch ex As Exception
             MessageBox.Show($"GSM_VentasRentaVariable_PeriodoMoneda: {ex.Message}")
         End Try

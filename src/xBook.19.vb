@@ -30,6 +30,7 @@ Partial Public Class xBook
                 End If
             End If
 
+            Return True
         Catch ex As Exception
             MessageBox.Show(String.Format("Aldevia_NoFacturar: {0}", ex.Message))
         End Try
@@ -65,6 +66,7 @@ Partial Public Class xBook
                 End If
 
             End If
+            Return True
         Catch ex As Exception
             MessageBox.Show(String.Format("ZenreVik: {0}", ex.Message))
         End Try

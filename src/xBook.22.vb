@@ -129,6 +129,7 @@ Partial Public Class xBook
                     End If
                 End If
             End If
+            Return True
         Catch ex As Exception
             MessageBox.Show($"GSM_Contratos_TipoDeRenta: {ex.Message}")
         End Try
@@ -184,6 +185,7 @@ Partial Public Class xBook
                 End If
             End If
 
+            Return True
         Catch ex As Exception
             MessageBox.Show($"GSM_ContratosRentas_CalculaImporte: {ex.Message}")
         End Try

@@ -46,6 +46,9 @@ Module Programa
             For Each s In Todos("set")
                 forma.objDocumentUI.WriteinHeaderField(s.Split("="c)(0), s.Substring(s.IndexOf("="c) + 1))
             Next
+            For Each t In Todos("tag")
+                forma.objDocumentUI.Campo(t.Split("="c)(0)).Editor.Tag = t.Substring(t.IndexOf("="c) + 1)
+            Next
             For Each c In Todos("cell")
                 Dim renglon = c.Split(":"c)(0), resto = c.Substring(c.IndexOf(":"c) + 1)
                 forma.BookDataset.dtDet.Rows(CInt(renglon))(resto.Split("="c)(0)) = resto.Substring(resto.IndexOf("="c) + 1)

@@ -32,6 +32,7 @@ Public Module Entorno
     Public Function Ejecutar(llamada As Func(Of Boolean), ParamArray respuestas As String()) As Tuple(Of Boolean, List(Of String))
         Using c As New Contestador(respuestas)
             Dim r = llamada()
+            Application.DoEvents()
             Return Tuple.Create(r, c.Dialogos)
         End Using
     End Function

@@ -69,17 +69,18 @@ Module Programa
             Application.DoEvents()
 
             Dim antes = forma.Estado()
-            Dim resultado As Boolean
             Using contestador As New Contestador(Todos("answer").ToArray)
-                If Valor("v", Nothing) IsNot Nothing Then
-                    resultado = xBook.Validacion_Avanzada_(forma, remitente, Valor("v", Nothing))
-                ElseIf Valor("f", Nothing) IsNot Nothing Then
-                    resultado = xBook.Funcion_Avanzada_(forma, remitente, Valor("f", Nothing))
-                Else
-                    resultado = BookEventHandlers.ExecuteHandler(forma, Valor("e", ""), Valor("in", Nothing), Valor("out", Nothing))
-                End If
-                Application.DoEvents()
-                Console.WriteLine($"Resultado: {resultado}")
+                ' Each --v, --f and --e runs in the order given, as the host calls them.
+                For Each llamada In opciones.Where(Function(o) {"v", "f", "e"}.Contains(o.Key))
+                    Dim resultado As Boolean
+                    Select Case llamada.Key
+                        Case "v" : resultado = xBook.Validacion_Avanzada_(forma, remitente, llamada.Value)
+                        Case "f" : resultado = xBook.Funcion_Avanzada_(forma, remitente, llamada.Value)
+                        Case Else : resultado = BookEventHandlers.ExecuteHandler(forma, llamada.Value, Valor("in", Nothing), Valor("out", Nothing))
+                    End Select
+                    Application.DoEvents()
+                    Console.WriteLine($"Resultado: {resultado}")
+                Next
                 For Each d In contestador.Dialogos
                     Console.WriteLine($"Diálogo: {d}")
                 Next

@@ -410,10 +410,14 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
             For Each col As DataGridViewColumn In dgvdetail.Columns
                 e($"dgvdetail.{col.Name} (visible)") = col.Visible.ToString
                 e($"dgvdetail.{col.Name} (solo lectura)") = col.ReadOnly.ToString
-                For Each r As DataGridViewRow In dgvdetail.Rows.Cast(Of DataGridViewRow).Where(Function(x) Not x.IsNewRow)
-                    e($"dgvdetail[{r.Index}].{col.Name}") = Convert.ToString(r.Cells(col.Index).Value)
-                Next
             Next
+            If BookDataset.dtDet IsNot Nothing Then
+                For i = 0 To BookDataset.dtDet.DefaultView.Count - 1
+                    For Each col As DataColumn In BookDataset.dtDet.Columns
+                        e($"dgvdetail[{i}].{col.ColumnName}") = Convert.ToString(BookDataset.dtDet.DefaultView(i)(col.ColumnName))
+                    Next
+                Next
+            End If
             e("SaveBarButtonItem (habilitado)") = SaveBarButtonItem.Enabled.ToString
             e("DeleteDocumentBarButtonItem (habilitado)") = DeleteDocumentBarButtonItem.Enabled.ToString
             Return e

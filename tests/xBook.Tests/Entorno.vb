@@ -8,6 +8,10 @@ Imports LORVAVEX.PROCNASA.DataAccess
 Public Module Entorno
 
     Public Function NuevaBase(ParamArray sentencias As String()) As String
+        ' The forms of the previous test are closed, so that they do not pile up.
+        For Each f In Application.OpenForms.Cast(Of Form).ToList
+            If Not f.InvokeRequired Then f.Dispose()
+        Next
         Dim archivo = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString & ".db")
         Dim cadena = $"Data Source={archivo};Version=3"
         With LORVAVEX.PROCNASA.GLOBAL.CONFIG

@@ -28,12 +28,14 @@ Public Class Servicio
         Dim hilo As New Thread(Sub()
                                    Do
                                        Dim contexto = _escucha.GetContext()
-                                       Try
-                                           Responder(contexto)
-                                       Catch ex As Exception
-                                           contexto.Response.StatusCode = 500
-                                           contexto.Response.Close()
-                                       End Try
+                                       ThreadPool.QueueUserWorkItem(Sub()
+                                                                        Try
+                                                                            Responder(contexto)
+                                                                        Catch ex As Exception
+                                                                            contexto.Response.StatusCode = 500
+                                                                            contexto.Response.Close()
+                                                                        End Try
+                                                                    End Sub)
                                    Loop
                                End Sub) With {.IsBackground = True}
         hilo.Start()
@@ -55,6 +57,7 @@ Public Class Servicio
                         $"<r:BusquedaPorNuiResponse xmlns:r=""{Espacio}""><r:return>{cuerpo}</r:return></r:BusquedaPorNuiResponse></s:Body></s:Envelope>"
         Dim datos = Text.Encoding.UTF8.GetBytes(respuesta)
         contexto.Response.ContentType = "text/xml; charset=utf-8"
+        contexto.Response.KeepAlive = False
         contexto.Response.ContentLength64 = datos.Length
         contexto.Response.OutputStream.Write(datos, 0, datos.Length)
         contexto.Response.Close()

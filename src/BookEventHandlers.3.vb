@@ -355,14 +355,13 @@ Partial Public Class BookEventHandlers
                     If dgvDetalle.Columns("CantAutCompra").Visible Then 'Revisa si alguna requisición fue autorizada para compra.
                         Dim dr1 As DataRow()
                         Dim sCode As String
-                        ' These are declared outside the loop, so a DBNull field on a row
-                        ' keeps the previous row's value.
-                        Dim CantidadAutorizada As Double = 0
-                        Dim Proveedor As Integer = 0
-                        Dim Precio As Double = 0
                         dr1 = CType(dgvDetalle.DataSource, DataTable).Select("", "", DataViewRowState.CurrentRows)
                         If dr1 IsNot Nothing AndAlso dr1.Length > 0 Then
                             For Each rr As DataRow In dr1
+                                ' Each row is judged on its own values: a DBNull field reads as 0.
+                                Dim CantidadAutorizada As Double = 0
+                                Dim Proveedor As Integer = 0
+                                Dim Precio As Double = 0
                                 ' When DoctoOrigen is "0", the line quantity is replaced by
                                 ' the authorized purchase quantity.
                                 If DocOrigen = "0" Then rr("cantidad") = rr("CantAutCompra")

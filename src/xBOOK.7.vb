@@ -203,7 +203,11 @@ Partial Public Class xBook
                                         ' The saved rate is kept only while the stored line still
                                         ' holds the same item code, so a later catalog rate change
                                         ' does not alter lines already saved with this document.
+                                        ' Any other item takes the catalog rate.
                                         douPorcIVA = dtPartidaDoc.Rows(0)("PORCIVA").ToString().Trim()
+                                    Else
+                                        strSQLQuery = String.Format("select isnull(impuesto,0) from " & strTable_Enc & " where num_doc > 0 and CLAVE = '{0}';", strCodigoSql)
+                                        douPorcIVA = CDbl(SqlHelper.ExecuteScalar(strSQLQuery, CONFIG.SystemConnectionString))
                                     End If
                                 Else
                                     ' With no stored line for this IdDet, the catalog rate is

@@ -58,20 +58,19 @@ Partial Public Class xBook
                 Dim cC As New WSConsultaCiudadano.ciudadano
 
                 cC = C.BusquedaPorNui("<CLIENT_ID>", "<AGENCY_ID>", "<SERVICE_USER>", "<SERVICE_PASSWORD>", Cedula)
-                Book.objDocumentUI.WriteinHeaderField("nomCompleto", cC.Nombre)
-                Book.objDocumentUI.WriteinHeaderField("fhaNacimiento", cC.FechaNacimiento)
-                ' Any value other than "HOMBRE", including an empty one, becomes "F".
-                Book.objDocumentUI.WriteinHeaderField("sexo", IIf(cC.Sexo = "HOMBRE", "M", "F"))
-                Book.objDocumentUI.WriteinHeaderField("domicilio", cC.Calle + " " + cC.NumeroCasa + " " + cC.Domicilio)
-                Book.objDocumentUI.WriteinHeaderField("instruccion", cC.Instruccion)
-                Book.objDocumentUI.WriteinHeaderField("lugarNacimiento", cC.LugarNacimiento)
-                Book.objDocumentUI.WriteinHeaderField("estadoCivil", cC.EstadoCivil)
-                Book.objDocumentUI.WriteinHeaderField("profesion", cC.Profesion)
-
-                ' The fields are written before the error code is checked, so they are overwritten
-                ' even when the lookup fails.
+                ' The fields are written only when the registry found the cédula.
                 If cC.CodigoError <> "000" Then
                     MessageBox.Show("No existe cédula en Registro Civil; o no hay conexión a webService.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Else
+                    Book.objDocumentUI.WriteinHeaderField("nomCompleto", cC.Nombre)
+                    Book.objDocumentUI.WriteinHeaderField("fhaNacimiento", cC.FechaNacimiento)
+                    ' Any value other than "HOMBRE", including an empty one, becomes "F".
+                    Book.objDocumentUI.WriteinHeaderField("sexo", IIf(cC.Sexo = "HOMBRE", "M", "F"))
+                    Book.objDocumentUI.WriteinHeaderField("domicilio", cC.Calle + " " + cC.NumeroCasa + " " + cC.Domicilio)
+                    Book.objDocumentUI.WriteinHeaderField("instruccion", cC.Instruccion)
+                    Book.objDocumentUI.WriteinHeaderField("lugarNacimiento", cC.LugarNacimiento)
+                    Book.objDocumentUI.WriteinHeaderField("estadoCivil", cC.EstadoCivil)
+                    Book.objDocumentUI.WriteinHeaderField("profesion", cC.Profesion)
                 End If
             End If
             Return True

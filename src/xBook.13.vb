@@ -277,8 +277,9 @@ Partial Public Class xBook
                                             End If
                                         End If
                                         ' The source document's price replaces the average
-                                        ' cost set above.
+                                        ' cost set above, and the totals follow it.
                                         MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("PrecioUnitario"), 5)
+                                        Inventarios_ValidaTotalesDet(ClientForm, ClaveControl)
                                     Else
                                         MsgBox("El articulo no se encuentra en el documento de Entrada.")
                                         Return False

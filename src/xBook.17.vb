@@ -16,7 +16,8 @@ Partial Public Class xBook
             doc.SetNumDocto(1)
             Dim clave As String = ClientForm.objDocumentUI.GetFieldValue("ClaveProveedor").ToString.Trim
             Dim factura As String = ClientForm.objDocumentUI.GetFieldValue("Factura").ToString.Trim
-            Dim NumDoc As Integer = ClientForm.objDocumentUI.GetFieldValue("Documento").ToString.Trim
+            ' A blank Documento is an unsaved document.
+            Dim NumDoc As Integer = IIf(ClientForm.objDocumentUI.GetFieldValue("Documento").ToString.Trim = "", 0, ClientForm.objDocumentUI.GetFieldValue("Documento").ToString.Trim)
             Dim iTipoDocumento As Integer = ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString.Trim
             ' A blank ID_EDI becomes 0, so the second comparison cannot match a real document
             ' type.

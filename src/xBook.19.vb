@@ -45,7 +45,7 @@ Partial Public Class xBook
             If Not Book.objDocumentUI Is Nothing Then
 
                 Dim dgrd As DataGridView = CType(sender, DataGridView)
-                Dim cve As String = dgrd.CurrentRow.Cells("ClaveProducto").Value
+                Dim cve As String = If(IsDBNull(dgrd.CurrentRow.Cells("ClaveProducto").Value), Nothing, dgrd.CurrentRow.Cells("ClaveProducto").Value)
                 Dim valor As String = dgrd.CurrentCell.Value
 
                 Dim sql As New System.Text.StringBuilder("")

@@ -23,11 +23,18 @@ Partial Public Class xBook
     ''' </summary>
     Private Shared Function Compras_ValidaTotalesEnc(ByVal ClientForm As Object, ByVal ClaveControl As Object) As Boolean
         Try
-            Dim Subtotal As Double = Val(ClientForm.objDocumentUI.GetFieldValue("TotalSubTotal").ToString)
-            Dim PorcIVA As Double = Val(ClientForm.objDocumentUI.GetFieldValue("PorcTotalIVA").ToString)
-            Dim TotalIVA As Double = Val(ClientForm.objDocumentUI.GetFieldValue("TotalIVA").ToString)
-            Dim IEPS As Double = Val(ClientForm.objDocumentUI.GetFieldValue("IEPS").ToString)
-            Dim Descuento As Double = Val(ClientForm.objDocumentUI.GetFieldValue("Descuento").ToString)
+            ' Los importes se leen en la cultura actual, como los escribe Compras_ValidaTotalesDet;
+            ' uno vacío o ilegible cuenta como 0.
+            Dim Importe = Function(Campo As String) As Double
+                              Dim Valor As Double = 0
+                              Double.TryParse(Convert.ToString(ClientForm.objDocumentUI.GetFieldValue(Campo)).Trim, Valor)
+                              Return Valor
+                          End Function
+            Dim Subtotal As Double = Importe("TotalSubTotal")
+            Dim PorcIVA As Double = Importe("PorcTotalIVA")
+            Dim TotalIVA As Double = Importe("TotalIVA")
+            Dim IEPS As Double = Importe("IEPS")
+            Dim Descuento As Double = Importe("Descuento")
             Dim TipodeIVA As String = ClientForm.objDocumentUI.GetFieldValue("TipodeIVA").ToString.Trim
             Dim ImporteDesc As Double = 0
 
@@ -49,7 +56,7 @@ Partial Public Class xBook
             ClientForm.objDocumentUI.WriteinHeaderField("TotalGeneral", TotalGeneral.ToString)
 
             For Each Retencion As String In {"RetIVA", "RetISR", "RetFlete", "RetIVAxArren", "RetISRxArren"}
-                TotalGeneral -= Val(ClientForm.objDocumentUI.GetFieldValue(Retencion).ToString)
+                TotalGeneral -= Importe(Retencion)
             Next
             ClientForm.objDocumentUI.WriteinHeaderField("GranTotal", TotalGeneral.ToString)
             Return True

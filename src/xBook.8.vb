@@ -112,7 +112,7 @@ Partial Public Class xBook
 
         Try
 
-            If Not String.IsNullOrEmpty(dgv.CurrentRow.Cells("Cantidad").Value) Then
+            If Not String.IsNullOrEmpty(Convert.ToString(dgv.CurrentRow.Cells("Cantidad").Value)) Then
                 If dgv.CurrentRow.Cells("Cantidad").Value.ToString.Trim <> "" Then
                     If CDbl(dgv.CurrentRow.Cells("Cantidad").Value) <= 0 Then
                         MsgBox("El campo cantidad no puede contener negativos, ni cero.")

@@ -121,10 +121,10 @@ Partial Public Class xBook
             myBookDTG.CurrentRow.Cells("ObservacionesDet10").Value = ""
             myBookDTG.CurrentRow.Cells("ExtraNumericoDet10").Value = 0
             ' "A123" stores "A" in ObservacionesDet10 and "123" in ExtraNumericoDet10. "123"
-            ' stores only the number.
+            ' stores only the number. An empty folio stores nothing.
             If IsNumeric(pcObserva) Then
                 myBookDTG.CurrentRow.Cells("ExtraNumericoDet10").Value = pcObserva
-            Else
+            ElseIf pcObserva <> "" Then
                 myBookDTG.CurrentRow.Cells("ObservacionesDet10").Value = pcObserva.Substring(0, 1)
                 myBookDTG.CurrentRow.Cells("ExtraNumericoDet10").Value = pcObserva.Substring(1)
             End If

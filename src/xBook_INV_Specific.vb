@@ -200,12 +200,23 @@ Partial Public Class xBook
 
 
     ''' <summary>
-    ''' Always accepts the supplier.
+    ''' Valida la clave del proveedor: ClaveProveedor guarda su RFC. Vacía pasa; un RFC sin registro
+    ''' guardado en eSupplier se rechaza.
     ''' </summary>
     Private Shared Function Inventarios_ValidaProveedor(ByVal ClientForm As Object, ByVal ClaveControl As Object) As Boolean
-
-        Return True
-
+        Try
+            Dim ClaveProveedor As String = ClientForm.objDocumentUI.GetFieldValue("ClaveProveedor").ToString.Trim
+            If ClaveProveedor = String.Empty Then Return True
+            Dim Tabla As String = CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName("eSupplier")
+            If SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM " & Tabla & " WHERE RFC = @RFC AND NUM_DOC > 0", [GLOBAL].CONFIG.SystemConnectionString, New SqlParameter("@RFC", ClaveProveedor)) = 0 Then
+                MessageBox.Show("No existe el proveedor " & ClaveProveedor, "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Return False
+            End If
+            Return True
+        Catch ex As Exception
+            MsgBox(String.Format("Inventarios_ValidaProveedor. Error : {0}", ex.Message))
+            Return False
+        End Try
     End Function
 
 
@@ -221,8 +232,8 @@ Partial Public Class xBook
         Dim _idDocumento As Object = ClientForm.objDocumentUI.GetFieldValue("Id")
         Dim idDocumento As Integer = 0
 
-        ' A missing Id is treated as a new document.
-        If _idDocumento Is Nothing Then
+        ' A missing or blank Id is treated as a new document.
+        If _idDocumento Is Nothing OrElse _idDocumento.ToString.Trim = "" Then
             idDocumento = 0
         Else
             idDocumento = Integer.Parse(_idDocumento.ToString)

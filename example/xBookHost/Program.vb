@@ -51,7 +51,8 @@ Module Programa
             Next
             For Each c In Todos("cell")
                 Dim renglon = c.Split(":"c)(0), resto = c.Substring(c.IndexOf(":"c) + 1)
-                forma.BookDataset.dtDet.Rows(CInt(renglon))(resto.Split("="c)(0)) = resto.Substring(resto.IndexOf("="c) + 1)
+                Dim celda = resto.Substring(resto.IndexOf("="c) + 1)
+                forma.BookDataset.dtDet.Rows(CInt(renglon))(resto.Split("="c)(0)) = If(celda = "", CObj(DBNull.Value), celda)
             Next
 
             Dim remitente As Object = Nothing

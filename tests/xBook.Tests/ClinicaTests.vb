@@ -93,6 +93,8 @@ Public Class ClinicaTests
         Assert.Equal(New Date(1985, 3, 15), forma.objDocumentUI.GetFieldValue("fhaNacimiento"))
         r = Validar(forma, "Clinica_RegistroCivil_ValidaCedula", "Cedula", "0102030405")
         Assert.Contains("No existe cédula en Registro Civil", r.Item2.Single)
+        Assert.Equal("PEREZ LOPEZ JUAN CARLOS", forma.objDocumentUI.GetFieldValue("nomCompleto"))
+        Assert.Equal("M", forma.objDocumentUI.GetFieldValue("sexo"))
     End Sub
 
     <Fact>

@@ -51,6 +51,14 @@ Public Class ComprasTests
     End Sub
 
     <Fact>
+    Public Sub ValidaClave_en_documento_guardado_otro_articulo_toma_el_IVA_del_catalogo()
+        Dim forma = Documento(5, "Codigo,Cantidad,PorcIVA", {"'A0',2,4"}, "TipodeDocumento=1", "TipodeIVA=2", "ClaveProveedor=PRO010101AB1")
+        forma.BookDataset.dtDet.Rows(0)("Codigo") = "A1"
+        Assert.True(EnRenglon(forma, "Codigo", "Compras_ValidaClave").Item1)
+        Assert.Equal(16D, Celda(forma, "PorcIVA"))
+    End Sub
+
+    <Fact>
     Public Sub ValidaPrecioU_tope_de_precios_y_tolerancia_sobre_el_ultimo_precio()
         Dim forma = Documento(0, "Codigo,Cantidad,PrecioUnitario", {"'A1',2,35"}, "TipodeDocumento=1", "ClaveProveedor=PRO010101AB1")
         Dim r = EnRenglon(forma, "PrecioUnitario", "Compras_ValidaPrecioU", "No")
@@ -88,6 +96,15 @@ Public Class ComprasTests
         Dim r = Ejecutar(Function() xBook.Validacion_Avanzada_(forma, Campo(forma, "ClaveProveedor"), "Compras_ValidaProveedor"))
         Assert.False(r.Item1)
         Assert.Contains("No existe el proveedor XXX010101AB1", r.Item2.Single)
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-EC")
+        Try
+            forma.objDocumentUI.WriteinHeaderField("TotalSubTotal", "1050,5")
+            Assert.True(xBook.Validacion_Avanzada_(forma, Campo(forma, "TipodeIVA"), "Compras_ValidaTotalesEnc"))
+            Assert.Equal("80,04", forma.objDocumentUI.GetFieldValue("TotalIVA"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
     End Sub
 
     <Fact>
@@ -127,6 +144,10 @@ Public Class ComprasTests
         r = EnRenglon(forma, "Cantidad", "Compras_ValidaCantidad")
         Assert.False(r.Item1)
         Assert.Contains("ni cero", r.Item2.Single)
+        forma.BookDataset.dtDet.Rows(0)("Cantidad") = DBNull.Value
+        r = EnRenglon(forma, "Cantidad", "Compras_ValidaCantidad")
+        Assert.True(r.Item1)
+        Assert.Empty(r.Item2)
     End Sub
 
     <Fact>
@@ -176,6 +197,10 @@ Public Class ComprasTests
         r = Ejecutar(Function() BookEventHandlers.ExecuteHandler(forma, "comprasvalidadocumentogeneral", "", ""))
         Assert.False(r.Item1)
         Assert.Contains("no puede ser mayor que la existencia", r.Item2.Single)
+        forma = Documento(4, "Codigo,Cantidad,CantAutCompra,PrecioUnitario,FolioProveedor", {"'A1',2,2,22,1", "'A2',1,1,0,NULL"}, "TipodeDocumento=3", "DoctoOrigen=1")
+        r = Ejecutar(Function() BookEventHandlers.ExecuteHandler(forma, "comprasvalidadocumentogeneral", "", ""))
+        Assert.True(r.Item1)
+        Assert.Empty(r.Item2)
         SqlHelper.ExecuteNonQuery("INSERT INTO COM_DocumentoGeneralENC (CVE_ENC,CVE_BLOQ,NUM_DOC,TipodeDocumento,OrdendeCompra,Estatus,FueFaltante) VALUES (3,9,3,1,'700','A','N')", cadena)
         forma = Abrir("INV_DocumentoGeneral", 0, "OrdendeCompra=700", "Estatus=N")
         Assert.True(BookEventHandlers.ExecuteHandler(forma, "comprasdeshabilitaoc", "", ""))

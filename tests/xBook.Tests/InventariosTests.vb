@@ -133,12 +133,33 @@ Public Class InventariosTests
             Assert.False(r.Item1)
             Assert.Contains("documento de Entrada", r.Item2.Single)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub Devolucion_a_proveedor_toma_el_precio_de_la_entrada_y_recalcula()
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO INV_TipoDocumentoENC VALUES (3,3,3,5,'Devolución a proveedor','S')", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        Dim forma = Documento(5, "A1,5,NULL,16")
+        forma.objDocumentUI.WriteinHeaderField("DocumentoEntrad", "7")
+        Assert.True(EnRenglon(forma, 0, "Codigo", "Inventarios_ValidaClave").Item1)
+        Assert.Equal(24D, CDec(Celda(forma, 0, "PrecioUnitario")))
+        Assert.Equal(120D, CDec(Celda(forma, 0, "SubTotal")))
+        Assert.Equal(19.2D, CDec(Celda(forma, 0, "ValorIVA")))
+    End Sub
+
+    <Fact>
+    Public Sub ValidaProveedor_por_RFC()
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO dbEnc12 VALUES (1,12,1,'PRO010101AB1','Proveedor Uno',16)", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        Dim forma = Abrir("INV_DocumentoGeneral", 0, "ClaveProveedor=XXX010101AB1")
+        Dim r = Ejecutar(Function() xBook.Validacion_Avanzada_(forma, Campo(forma, "ClaveProveedor"), "Inventarios_ValidaProveedor"))
+        Assert.False(r.Item1)
+        Assert.Contains("No existe el proveedor XXX010101AB1", r.Item2.Single)
+        forma.objDocumentUI.WriteinHeaderField("ClaveProveedor", "PRO010101AB1")
         Assert.True(xBook.Validacion_Avanzada_(forma, Campo(forma, "ClaveProveedor"), "Inventarios_ValidaProveedor"))
     End Sub
 
     <Fact>
     Public Sub Factura_repetida_del_proveedor()
-        Dim forma = Abrir("INV_DocumentoGeneral", 0, "TipodeDocumento=1", "Documento=0", "ClaveProveedor=P1", "Factura=F-1")
+        Dim forma = Abrir("INV_DocumentoGeneral", 0, "TipodeDocumento=1", "ClaveProveedor=P1", "Factura=F-1")
         Dim r = Ejecutar(Function() xBook.Validacion_Avanzada_(forma, Campo(forma, "Factura"), "Inventarios_ValidarFacturaXProveedor"))
         Assert.False(r.Item1)
         Assert.Contains("Ya existe el número de factura: F-1", r.Item2.Single)
@@ -148,7 +169,8 @@ Public Class InventariosTests
 
     <Fact>
     Public Sub EstatusDocumento_pide_confirmar_un_cambio_de_estatus()
-        Dim forma = Abrir("INV_DocumentoGeneral", 0, "Id=0", "Estatus=A")
+        LORVAVEX.PROCNASA.GLOBAL.gUsuario.Nivel = 1
+        Dim forma = Abrir("INV_DocumentoGeneral", 0, "Estatus=A")
         Assert.True(Ejecutar(Function() xBook.Validacion_Avanzada_(forma, Campo(forma, "Estatus"), "Inventarios_ValidaEstatusDocumento"), "Yes").Item1)
         Assert.False(Ejecutar(Function() xBook.Validacion_Avanzada_(forma, Campo(forma, "Estatus"), "Inventarios_ValidaEstatusDocumento"), "No").Item1)
         forma = Abrir("INV_DocumentoGeneral", 7)

@@ -76,6 +76,10 @@ Public Class VentasTests
         Assert.Equal("8001 - Habitación", forma.dgvdetail.Rows(1).Cells("Descripcion").Value)
         Assert.True(Validar(forma, "Garberex_ValidaEditable_Det", forma.dgvdetail).Item1)
         Assert.True(forma.dgvdetail.Rows(1).Cells("Descripcion").ReadOnly)
+        forma.BookDataset.dtDet.Rows(1)("ObservacionesDET8") = DBNull.Value
+        r = Validar(forma, "Garberex_BuscaFactura_Det", forma.dgvdetail)
+        Assert.True(r.Item1)
+        Assert.Empty(r.Item2)
     End Sub
 
     <Fact>
@@ -116,6 +120,11 @@ Public Class VentasTests
             Assert.True(Funcion(forma, nombre, forma.dgvdetail).Item1, nombre)
             Assert.Equal(33.5D, CDec(forma.dgvdetail.Rows(0).Cells("ValorUnitario").Value))
         Next
+        forma.BookDataset.dtDet.Rows(0)("ClaveProducto") = DBNull.Value
+        Dim sinClave = Funcion(forma, "ZenreVik", forma.dgvdetail)
+        Assert.True(sinClave.Item1)
+        Assert.Empty(sinClave.Item2)
+        Assert.Equal(33.5D, CDec(forma.dgvdetail.Rows(0).Cells("ValorUnitario").Value))
     End Sub
 
     <Fact>

@@ -19,6 +19,8 @@ Module Programa
 
         Try
             CrearBaseDeDatos()
+            ' The ERP hands the plug-in its connection settings.
+            Mod_Global.gConfig = LORVAVEX.PROCNASA.GLOBAL.CONFIG
             For Each sentencia In Todos("sql")
                 SqlHelper.ExecuteNonQuery(sentencia, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
             Next
@@ -40,6 +42,8 @@ Module Programa
             End If
 
             Dim forma = BookEditForm.Abrir(Valor("book", "General"), CInt(Valor("doc", "0")), Valor("form", Nothing))
+            Dim cita = Valor("cita", Nothing)
+            If cita IsNot Nothing Then forma.CustomObject = New Appointment With {.Start = CDate(cita.Split("/"c)(0)), .End = CDate(cita.Split("/"c)(1))}
             For Each p In Todos("prop")
                 CallByName(forma, p.Split("="c)(0), CallType.Let, p.Substring(p.IndexOf("="c) + 1))
             Next

@@ -188,6 +188,12 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
         Public Property HeaderTable As DataTable
     End Class
 
+    ''' <summary>The host calendar's appointment from which an event form is opened (the form's CustomObject).</summary>
+    Public Class Appointment
+        Public Property Start As Date
+        Public Property [End] As Date
+    End Class
+
     Public Class BarButtonItem
         Public Property Enabled As Boolean = True
     End Class
@@ -243,8 +249,11 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
             _form.dgvdetail.Columns(nombre).ReadOnly = soloLectura
         End Sub
 
+        ''' <summary>Locks or opens every detail column, so that one column can be reopened after.</summary>
         Public Sub ChangeDetailFieldsdReadOnlyProperty(soloLectura As Boolean)
-            _form.dgvdetail.ReadOnly = soloLectura
+            For Each col As DataGridViewColumn In _form.dgvdetail.Columns
+                col.ReadOnly = soloLectura
+            Next
         End Sub
 
         Public Sub SetEditControlsAsReadonly()
@@ -342,6 +351,10 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
             If numDoc = 0 Then
                 Dim nuevo = doc.dtEnc.NewRow
                 nuevo("CVE_ENC") = 0 : nuevo("CVE_BLOQ") = info.Id : nuevo("NUM_DOC") = 0
+                ' As the host's amount editors, a DECIMAL field starts at 0.
+                For Each col As DataColumn In doc.dtEnc.Columns
+                    If col.DataType Is GetType(Decimal) Then nuevo(col) = 0D
+                Next
                 doc.dtEnc.Rows.Add(nuevo)
             ElseIf doc.dtEnc.Rows.Count = 0 Then
                 Throw New ArgumentException($"No existe el documento {numDoc} del book {libro}")

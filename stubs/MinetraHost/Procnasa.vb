@@ -119,7 +119,8 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
 
         ''' <summary>The whole part of a number in Spanish words, upper case: 1250 gives "MIL DOSCIENTOS CINCUENTA".</summary>
         Public Shared Function Num2Text(valor As Double) As String
-            Dim n As Long = CLng(Math.Truncate(Math.Abs(valor)))
+            ' The whole part of the amount to the cent: 1.9999999999999998 is 2.
+            Dim n As Long = CLng(Math.Truncate(Math.Round(Math.Abs(valor), 2)))
             If n = 0 Then Return "CERO"
             Return If(valor < 0, "MENOS ", "") & Texto(n)
         End Function

@@ -112,7 +112,7 @@ Public Class ComprasTests
         SqlHelper.ExecuteNonQuery("INSERT INTO COM_DocumentoGeneralENC (CVE_ENC,CVE_BLOQ,NUM_DOC,TipodeDocumento,OrdendeCompra,Estatus,ClaveProveedor,NombreProveedor,TipodeIVA,PorcTotalIVA,Descuento) " &
                                   "VALUES (1,9,1,1,'500','N','PRO010101AB1','Proveedor Uno','2',16,0);" &
                                   "INSERT INTO COM_DocumentoGeneralDET (CVE_ENC,NUM_DOC,IDDET,Codigo,Descripcion,Cantidad,PrecioUnitario,PorcIVA,PorcIEPS) VALUES (1,1,1,'A1','Tornillo',4,22,16,0)", cadena)
-        Dim forma = Abrir("INV_DocumentoGeneral", 0, "TipodeDocumento=1", "OrdendeCompra=500", "TipoDescuento=0", "Descuento=0")
+        Dim forma = Abrir("INV_DocumentoGeneral", 0, "TipodeDocumento=1", "OrdendeCompra=500", "TipoDescuento=0")
         Dim r = Ejecutar(Function() xBook.Validacion_Avanzada_(forma, Campo(forma, "OrdendeCompra"), "Compras_ValidaOrdenCompra"))
         Assert.True(r.Item1)
         Assert.Equal("Proveedor Uno", forma.objDocumentUI.GetFieldValue("NombreProveedor"))
@@ -172,6 +172,10 @@ Public Class ComprasTests
         Dim forma = Documento(0, "Codigo,Cantidad,CantAutorizada", {"'A1',7,NULL"}, "ProcesadaOC=N", "Autorizada=N")
         BookEventHandlers.ExecuteHandler(forma, "comprasdeshabilitacontroles", "", "")
         Assert.Equal(7D, Celda(forma, "CantAutorizada"))
+        forma.objDocumentUI.WriteinHeaderField("Autorizada", "S")
+        BookEventHandlers.ExecuteHandler(forma, "comprasdeshabilitacontroles", "", "")
+        Assert.True(forma.dgvdetail.Columns("Codigo").ReadOnly)
+        Assert.False(forma.dgvdetail.Columns("docProveedor").ReadOnly)
         forma.objDocumentUI.WriteinHeaderField("ProcesadaOC", "S")
         BookEventHandlers.ExecuteHandler(forma, "comprasdeshabilitacontroles", "", "")
         Assert.False(forma.DeleteDocumentBarButtonItem.Enabled)

@@ -2,12 +2,6 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
 Imports LORVAVEX.MINETRA.xBook
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>An appointment of the host's calendar, as the form's CustomObject.</summary>
-Public Class Appointment
-    Public Property Start As Date
-    Public Property [End] As Date
-End Class
-
 ''' <summary>G4 Eventos y banquetes: event documents (book BANQ_EVENTOS) and their handlers.</summary>
 Public Class EventosTests
 
@@ -163,7 +157,7 @@ Public Class EventosTests
         Dim carpeta = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString)
         Dim sink As New SmtpSink.Servidor(0, carpeta)
         sink.Iniciar()
-        SqlHelper.ExecuteNonQuery($"INSERT INTO dbconfig99 VALUES ('127.0.0.1',{sink.Puerto},'eventos@salones.example','',0);" &
+        SqlHelper.ExecuteNonQuery($"UPDATE dbconfig99 SET SmtpPort = {sink.Puerto}, SmtpLogin = 'eventos@salones.example';" &
                                   "INSERT INTO BANQ_GralConfigENC VALUES (1,22,1,1,'gerente@salones.example','mal correo');" &
                                   "INSERT INTO eClientENC VALUES (1,25,1,'E1','Empresa Uno');INSERT INTO BANQ_EventoEquipoENC VALUES (1,29,1,1,1500)", cadena)
         Dim forma = Evento(1)

@@ -83,11 +83,11 @@ Public Class GeneralTests
 
     <Fact>
     Public Sub Importes_en_letra()
-        forma.objDocumentUI.WriteinHeaderField("TOTALAPAGAR", "1234.56")
+        forma.objDocumentUI.WriteinHeaderField("TOTALAPAGAR", "1024.10")
         Assert.True(Funcion("TotalAPagarALetra", "ImporteLetra").Item1)
-        Assert.Equal("MIL DOSCIENTOS TREINTA Y CUATRO  56/100", forma.objDocumentUI.GetFieldValue("ImporteLetra"))
+        Assert.Equal("MIL VEINTICUATRO  10/100", forma.objDocumentUI.GetFieldValue("ImporteLetra"))
         Assert.True(Funcion("NumeroALetra", "TOTALAPAGAR", "[ImporteLetra]").Item1)
-        Assert.Equal("MIL DOSCIENTOS TREINTA Y CUATRO", forma.objDocumentUI.GetFieldValue("ImporteLetra"))
+        Assert.Equal("MIL VEINTICUATRO", forma.objDocumentUI.GetFieldValue("ImporteLetra"))
     End Sub
 
     <Fact>
@@ -126,7 +126,8 @@ Public Class GeneralTests
     Public Sub deshabilitacontroles_deja_de_solo_lectura_encabezado_y_detalle()
         Assert.True(BookEventHandlers.ExecuteHandler(forma, " DeshabilitaControles", "", ""))
         Assert.True(CType(Campo(forma, "Nombre").Editor, TextBox).ReadOnly)
-        Assert.True(forma.dgvdetail.ReadOnly)
+        Assert.NotEmpty(forma.dgvdetail.Columns)
+        Assert.All(forma.dgvdetail.Columns.Cast(Of DataGridViewColumn), Sub(c) Assert.True(c.ReadOnly))
     End Sub
 
 End Class

@@ -203,7 +203,7 @@ Public Class VentasTests
         Dim carpeta = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString)
         Dim sink As New SmtpSink.Servidor(0, carpeta)
         sink.Iniciar()
-        Sql($"INSERT INTO dbconfig99 VALUES ('127.0.0.1',{sink.Puerto},'proyectos@empresa.example','',0)",
+        Sql($"UPDATE dbconfig99 SET SmtpPort = {sink.Puerto}, SmtpLogin = 'proyectos@empresa.example'",
             "INSERT INTO dbenc135 (CVE_ENC,CVE_BLOQ,NUM_DOC,Estatus,TipoProyecto) VALUES (1,135,12,'EN PROCESO','Proyecto')",
             "INSERT INTO dbenc169 (CVE_ENC,CVE_BLOQ,NUM_DOC,Estatus,Email) VALUES (1,169,30,'ABIERTO','cliente@cliente.example')")
         Dim forma = Abrir("Proyectos", 12, "Estatus=TERMINADO", "RaznSocial=ACME", "Instalador=Luis")

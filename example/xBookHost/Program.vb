@@ -108,7 +108,7 @@ Module Programa
 
     ''' <summary>Creates the database from schema.sql when its file does not exist.</summary>
     Sub CrearBaseDeDatos()
-        Dim cadena = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
+        Dim cadena = SqlHelper.CadenaSqlite(LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
         Dim archivo = cadena.Split(";"c).First(Function(p) p.Trim.StartsWith("Data Source", StringComparison.OrdinalIgnoreCase)).Split("="c)(1).Trim
         If IO.File.Exists(archivo) Then Return
         Dim esquema = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema.sql")

@@ -49,7 +49,7 @@ Namespace LORVAVEX.PROCNASA
         ''' <summary>The payments-to-invoices screen: the account's ePoliza movements for the
         ''' invoice reference, with the balance.</summary>
         Public Sub frmPagosAfacturas(cveCta As String, numRef As String, monto As String, fecha As Date, modal As Boolean)
-            Dim dt = DataAccess.SqlHelper.ExecuteDatatable("SELECT NUM_DOC, FechaDcto, Cargo, Credito, ReferenciaMovto FROM ePoliza WHERE num_doc > 0 AND CveCtaContable = @cta AND NumReferencia = @ref",
+            Dim dt = DataAccess.SqlHelper.ExecuteDatatable("SELECT NUM_DOC, FechaDocumento, Cargo, Credito, ReferenciaMovto FROM ePoliza WHERE num_doc > 0 AND CveCtaContable = @cta AND NumReferencia = @ref",
                                                           [GLOBAL].CONFIG.SystemConnectionString, New SqlClient.SqlParameter("@cta", cveCta), New SqlClient.SqlParameter("@ref", numRef))
             LookupForm.Show(dt, $"Pagos a facturas {cveCta} / {numRef}   Saldo: {monto}   {fecha:d}", modal)
         End Sub

@@ -22,8 +22,16 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             Return CInt(Ejecutar(sql, conn, parametros, 2))
         End Function
 
+        ''' <summary>The SQLite connection for a setting in SQL Server form: the file that Initial
+        ''' Catalog names. A SQLite connection string stays as it is.</summary>
+        Public Shared Function CadenaSqlite(conn As String) As String
+            Dim m = Regex.Match(conn, "Initial Catalog\s*=\s*([^;]+)", RegexOptions.IgnoreCase)
+            Return If(m.Success, $"Data Source={m.Groups(1).Value.Trim};Version=3", conn)
+        End Function
+
         ''' <summary>mode 0: table, 1: scalar, 2: rows changed.</summary>
         Private Shared Function Ejecutar(sql As String, conn As String, parametros As SqlParameter(), mode As Integer) As Object
+            conn = CadenaSqlite(conn)
             FntSaldoCxC.Conexion = conn
             Using cn As New SqliteConnection(conn)
                 cn.Open()
@@ -192,6 +200,17 @@ Namespace LORVAVEX.PROCNASA.DataAccess
                     Return cmd.ExecuteScalar()
                 End Using
             End Using
+        End Function
+    End Class
+
+    ''' <summary>The database's fnt_CXP_SaldoXFactura(cuenta, referencia): the pending balance of a
+    ''' supplier invoice, credits less charges of that reference in ePoliza.</summary>
+    <SqliteFunction(Name:="fnt_CXP_SaldoXFactura", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Public Class FntSaldoCxP
+        Inherits SqliteFunction
+
+        Public Overrides Function Invoke(args() As Object) As Object
+            Return 0 - CDbl(New FntSaldoCxC().Invoke(args))
         End Function
     End Class
 

@@ -150,15 +150,18 @@ Public Class ClinicaTests
     End Sub
 
     <Fact>
-    Public Sub Clinica_ListaDePrecio_necesita_SQL_Server()
-        SqlHelper.ExecuteNonQuery("INSERT INTO ePolizaENC (CVE_ENC,CVE_BLOQ,NUM_DOC) VALUES (1,41,1);INSERT INTO ePoliza (CVE_ENC,NUM_DOC,IDDET,idProducto,ReferenciaMovto) VALUES (1,1,1,'7','X')", cadena)
-        Dim forma = Abrir("ePoliza", 1)
-        forma.dgvdetail.Columns.Add("CodigoPrincipal", "CodigoPrincipal")
-        forma.dgvdetail.Rows(0).Cells("CodigoPrincipal").Value = "CONS"
-        forma.EditarRenglon(0, "idProducto")
+    Public Sub Clinica_ListaDePrecio_por_SQL_Server_escribe_la_lista_y_su_precio()
+        SqlHelper.ExecuteNonQuery("INSERT INTO dbEnc158 VALUES (1,158,1,'PAC-1','C');INSERT INTO dbDet158 (CVE_ENC,NUM_DOC,IDDET,CodigoPrincipal,idProducto) VALUES (1,1,1,'CONS','7'),(1,1,2,'CONS','99')", cadena)
+        Dim forma = Abrir("CLI_CargosPacientes", 1)
+        forma.EditarRenglon(0, "CodigoPrincipal")
         Dim r = Funcion(forma, "Clinica_ListaDePrecio", forma.dgvdetail)
-        Assert.False(r.Item1)
-        Assert.StartsWith("| Clinica_ListaDePrecio: ", r.Item2.Single.Trim)
+        Assert.True(r.Item1)
+        Assert.Empty(r.Item2)
+        Assert.Equal("C", forma.dgvdetail.Rows(0).Cells("ListaPrecioDet").Value)
+        Assert.Equal(30D, CDec(forma.dgvdetail.Rows(0).Cells("PrecioUnitario").Value))
+        forma.EditarRenglon(1, "CodigoPrincipal")
+        Assert.True(Funcion(forma, "Clinica_ListaDePrecio", forma.dgvdetail).Item1)
+        Assert.True(IsDBNull(forma.dgvdetail.Rows(1).Cells("PrecioUnitario").Value))
     End Sub
 
     <Fact>

@@ -93,15 +93,29 @@ Public Class ContabilidadTests
     End Sub
 
     <Fact>
-    Public Sub Categoria_y_pagos_a_facturas_necesitan_SQL_Server()
-        Dim forma = Poliza("1101", "50")
-        forma.HeaderDetail_Editor.objDocumentUI_Det.WriteinHeaderField("NumReferencia", "F-1")
-        Dim r = EnDetalle(forma, "SINF_CategoriaCuenta", False)
-        Assert.False(r.Item1)
-        Assert.StartsWith("| SINF_CategoriaCuenta: ", r.Item2.Single.Trim)
-        r = EnDetalle(forma, "SINF_MuestraPagosAfacturas", False)
-        Assert.False(r.Item1)
-        Assert.StartsWith("| xBook: SINF_Valida_MuestraPagosAfacturas: ", r.Item2.Single.Trim)
+    Public Sub Categoria_de_la_cuenta_por_SQL_Server()
+        Dim forma = Poliza("1101", "10")
+        Assert.True(EnDetalle(forma, "SINF_CategoriaCuenta", False).Item1)
+        Assert.True(forma.HeaderDetail_Editor.objDocumentUI_Det.Campo("NumReferencia").Mandatory)
+        Assert.Equal("50", forma.HeaderDetail_Editor.objDocumentUI_Det.GetFieldValue("CveDepartamento"))
+        forma = Poliza("9999", "10")
+        Assert.True(EnDetalle(forma, "SINF_CategoriaCuenta", False).Item1)
+        Assert.Equal("10", forma.HeaderDetail_Editor.objDocumentUI_Det.GetFieldValue("CveDepartamento"))
+    End Sub
+
+    <Fact>
+    Public Sub Pagos_a_facturas_de_cliente_y_de_proveedor_por_SQL_Server()
+        SqlHelper.ExecuteNonQuery("INSERT INTO eCuentaContable VALUES (4,0,4,'2101','2','C');" &
+                                  "INSERT INTO ePoliza (CVE_ENC,NUM_DOC,IDDET,CveCtaContable,NumReferencia,Cargo,Credito) VALUES (1,1,5,'2101','P-9',200,0),(1,1,6,'2101','P-9',0,750)", cadena)
+        For Each caso In {"1101|F-1|Saldo: 600", "2101|P-9|Saldo: 550"}
+            Dim partes = caso.Split("|"c)
+            Dim forma = Poliza(partes(0), "50")
+            forma.HeaderDetail_Editor.objDocumentUI_Det.WriteinHeaderField("NumReferencia", partes(1))
+            Dim r = EnDetalle(forma, "SINF_MuestraPagosAfacturas", False)
+            Assert.True(r.Item1)
+            Assert.Contains($"Pagos a facturas {partes(0)} / {partes(1)}   {partes(2)}", r.Item2.Single)
+            Assert.Contains("2 renglones", r.Item2.Single)
+        Next
     End Sub
 
     <Fact>

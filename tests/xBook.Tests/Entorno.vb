@@ -7,13 +7,20 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' rows, the document open in the host's form, and the dialogs answered.</summary>
 Public Module Entorno
 
+    ''' <summary>The SQL Server stand-in, on a free port, for the code that opens its own SqlConnection.</summary>
+    Private _servidor As SqlServer.Servidor
+
     Public Function NuevaBase(ParamArray sentencias As String()) As String
         ' The forms of the previous test are closed, so that they do not pile up.
         For Each f In Application.OpenForms.Cast(Of Form).ToList
             If Not f.InvokeRequired Then f.Dispose()
         Next
         Dim archivo = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString & ".db")
-        Dim cadena = $"Data Source={archivo};Version=3"
+        If _servidor Is Nothing Then
+            _servidor = New SqlServer.Servidor(0)
+            _servidor.Iniciar()
+        End If
+        Dim cadena = $"Data Source=127.0.0.1,{_servidor.Puerto};Initial Catalog={archivo};User ID=xbook;Password=xbook;Pooling=false"
         With LORVAVEX.PROCNASA.GLOBAL.CONFIG
             .SystemConnectionString = cadena : .CONN_STRING_BOOK = cadena : .EstuderConnectionString = cadena
         End With

@@ -74,18 +74,25 @@ Partial Public Class xBook
         Try
             Dim ClaveProveedor As String = ClientForm.objDocumentUI.GetFieldValue("ClaveProveedor").ToString.Trim
             If ClaveProveedor = String.Empty Then Return True
-            Dim Tabla As String = CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName("eSupplier")
-            Dim PorcIVA = SqlHelper.ExecuteScalar("SELECT PorcIVA FROM " & Tabla & " WHERE RFC = @RFC AND NUM_DOC > 0", CONFIG.SystemConnectionString, New SqlParameter("@RFC", ClaveProveedor))
-            If PorcIVA Is Nothing Then
-                MessageBox.Show("No existe el proveedor " & ClaveProveedor, "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                Return False
-            End If
+            Dim PorcIVA = PorcIVAProveedor(ClaveProveedor)
+            If PorcIVA Is Nothing Then Return False
             If Not IsDBNull(PorcIVA) Then ClientForm.objDocumentUI.WriteinHeaderField("PorcTotalIVA", PorcIVA.ToString)
             Return True
         Catch ex As Exception
             MsgBox(String.Format("Compras_ValidaProveedor. Error : {0}", ex.Message))
             Return False
         End Try
+    End Function
+
+    ''' <summary>
+    ''' El PorcIVA del proveedor guardado en el book eSupplier cuyo RFC es ClaveProveedor. Sin
+    ''' proveedor avisa "No existe el proveedor ..." y devuelve Nothing.
+    ''' </summary>
+    Private Shared Function PorcIVAProveedor(ByVal ClaveProveedor As String) As Object
+        Dim Tabla As String = CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName("eSupplier")
+        Dim PorcIVA = SqlHelper.ExecuteScalar("SELECT PorcIVA FROM " & Tabla & " WHERE RFC = @RFC AND NUM_DOC > 0", CONFIG.SystemConnectionString, New SqlParameter("@RFC", ClaveProveedor))
+        If PorcIVA Is Nothing Then MessageBox.Show("No existe el proveedor " & ClaveProveedor, "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Return PorcIVA
     End Function
 
 #End Region

@@ -207,12 +207,7 @@ Partial Public Class xBook
         Try
             Dim ClaveProveedor As String = ClientForm.objDocumentUI.GetFieldValue("ClaveProveedor").ToString.Trim
             If ClaveProveedor = String.Empty Then Return True
-            Dim Tabla As String = CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName("eSupplier")
-            If SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM " & Tabla & " WHERE RFC = @RFC AND NUM_DOC > 0", [GLOBAL].CONFIG.SystemConnectionString, New SqlParameter("@RFC", ClaveProveedor)) = 0 Then
-                MessageBox.Show("No existe el proveedor " & ClaveProveedor, "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                Return False
-            End If
-            Return True
+            Return PorcIVAProveedor(ClaveProveedor) IsNot Nothing
         Catch ex As Exception
             MsgBox(String.Format("Inventarios_ValidaProveedor. Error : {0}", ex.Message))
             Return False

@@ -42,9 +42,9 @@ Partial Public Class BookEventHandlers
                         ' literal. Orders with status 'C' are excluded.
                         Dim objBDS As New CLS_BookDataset("COM_DocumentoGeneral", "ordendecompra='" & OrdenCompra.Replace("'", "''") & "' and estatus<> 'C'")
                         Dim objComBook As New CLS_Book_Document(New CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook("COM_DocumentoGeneral"))
-                        objComBook.SetNumDocto(objBDS.HeaderTable.Rows(0)("num_doc"))
                         If objBDS.HeaderTable IsNot Nothing Then
                             If objBDS.HeaderTable.Rows.Count > 0 Then
+                                objComBook.SetNumDocto(objBDS.HeaderTable.Rows(0)("num_doc"))
                                 Dim nDoctoActual As Integer
                                 ' An empty document number leaves 0, which the code below
                                 ' treats as a new, unsaved receipt.
@@ -95,7 +95,7 @@ Partial Public Class BookEventHandlers
                                         For Each rwTemp As DataRow In dtTemp.Rows
                                             For Each rwFalt As DataRow In objComBook.dtDet.Rows
                                                 If rwFalt("Codigo") = rwTemp("Codigo").ToString Then
-                                                    If rwFalt("CantFaltante") > 0 Then
+                                                    If rwFalt("CantFaltante") > 0 OrElse CStr(objBDS.HeaderTable.Rows(0)("Estatus")) = "F" Then
                                                         If nDoctoActual <> 0 Then
                                                             Dim strfalt As String = String.Format("select DD.Cantidad from INV_DocumentoGeneralDET DD INNER JOIN INV_DocumentoGeneralENC DG ON DD.CVE_ENC=DG.CVE_ENC where DG.num_doc={0} and DD.Codigo='{1}' and isnull(DG.OrdendeCompra,'')<>'' and DG.Estatus <> 'C';", nDoctoActual, Convert.ToString(rwFalt("Codigo")).Replace("'", "''"))
                                                             Dim cantfalt As Double = 0
@@ -115,8 +115,8 @@ Partial Public Class BookEventHandlers
                                                         If rwFalt("CantFaltante") < 0 Then rwFalt("CantFaltante") = 0
                                                         rwTemp("Cantidad") = CDbl(rwTemp("Cantidad").ToString) - rwFalt("CantFaltante")
                                                     Else
-                                                        ' The order line had nothing missing, so the
-                                                        ' shortfall is recomputed from the ordered quantity.
+                                                        ' A line of an order not yet received (N) has no
+                                                        ' shortfall, so it is computed from the ordered quantity.
                                                         ' For example, 10 ordered − 7 received leaves 3
                                                         ' missing, and 12 received clamps to 0 on the next
                                                         ' line.

@@ -73,8 +73,9 @@ Partial Public Class BookEventHandlers
                 Dim errLine As Integer = 0, advLine As Integer = 0
                 For Each row As DataRow In dr
                     Dim code As String = row.Item("Articulo").ToString
-                    If Not IsDBNull(row("PrecioPromedio")) Then dPrecioPromedio = CDbl(row("PrecioPromedio"))
-                    If Not IsDBNull(row("Diferencia")) Then dffPromValido = CDbl(row("Diferencia"))
+                    ' Each row is judged on its own values: a DBNull field reads as 0.
+                    dPrecioPromedio = If(IsDBNull(row("PrecioPromedio")), 0, CDbl(row("PrecioPromedio")))
+                    dffPromValido = If(IsDBNull(row("Diferencia")), 0, CDbl(row("Diferencia")))
                     ' The loop position is used as the grid row index, so the grid must list
                     ' the same current rows in the same order as the table.
                     If PintaCamposErroneos(code, grdProductos, errLine, strTabla, dPrecioPromedio, dffPromValido) > 0 Then nErrores += 1

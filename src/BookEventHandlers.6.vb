@@ -277,8 +277,8 @@ Partial Public Class BookEventHandlers
     ''' </summary>
     ''' <param name="eBookForm"></param>
     Public Shared Function EventosNetCancelarEvento(eBookForm As Object) As Boolean
-        ' The default allows the event. False is returned only for a bad date range or a missing
-        ' cancellation reason. After an exception the result is still True.
+        ' The default allows the event. False is returned for a bad date range, a missing
+        ' cancellation reason, or after an exception.
         EventosNetCancelarEvento = True
         Try
             If eBookForm IsNot Nothing AndAlso eBookForm.GetType().Name = "xEBC850010" Then ' NOMBRE DEL FORMULARIO
@@ -349,6 +349,7 @@ Partial Public Class BookEventHandlers
 
         Catch ex As Exception
             MessageBox.Show(String.Format("EventosNetCancelarEvento: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            EventosNetCancelarEvento = False
         End Try
 
     End Function

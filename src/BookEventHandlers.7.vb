@@ -268,7 +268,7 @@ Partial Public Class BookEventHandlers
                                                    String.Format("end {0}", vbCrLf) +
                                                    "").Replace("<HEADERTABLE>", strTableName).Replace("<IDEVENTO>", IdEvento), connString)
                 If ((Tabla IsNot Nothing) AndAlso (Tabla.Rows.Count > 0)) Then
-                    NombreContacto = Tabla.Rows(0)("Nombre")
+                    NombreContacto = Tabla.Rows(0)("Nombre").ToString().Trim()
                     TelefonoFijo = Tabla.Rows(0)("TelefonoFijo").ToString().Trim()
                     TelefonoMovil = Tabla.Rows(0)("TelefonoMovil").ToString().Trim()
                 End If

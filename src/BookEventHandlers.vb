@@ -99,7 +99,7 @@ Partial Public Class BookEventHandlers
                 Case "combinadatosfront"
                     combinadatosfront(eBookEditForm, InParameters, OutParameters, LORVAVEX.EVRERA.GLOBAL.CONFIG.CONN_STRING_BOOK)
                 Case "insertinfdes82"
-                    insertinfdes82(eBookEditForm, InParameters, LORVAVEX.EVRERA.GLOBAL.CONFIG.CONN_STRING_BOOK)
+                    Return insertinfdes82(eBookEditForm, InParameters, LORVAVEX.EVRERA.GLOBAL.CONFIG.CONN_STRING_BOOK)
             End Select
         End If
         ' Reached by every handler that does not return a value of its own.

@@ -44,7 +44,7 @@ Partial Public Class BookEventHandlers
                 End If
 
             End If
-
+            Return True
         Catch ex As Exception
             MessageBox.Show(String.Format("combindatos: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
@@ -103,7 +103,7 @@ Partial Public Class BookEventHandlers
                 End If
 
             End If
-
+            Return True
         Catch ex As Exception
             MessageBox.Show(String.Format("combindatos: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
@@ -148,13 +148,13 @@ Partial Public Class BookEventHandlers
                     Campo = s.Substring(1)
                     Tam = Campo.Length
                     Campo = Campo.Substring(0, Tam - 1)
-                    listaParametros.Add("Campos", $"{Campo}")
+                    If Not listaParametros.ContainsKey("Campos") Then listaParametros.Add("Campos", $"{Campo}")
                 End If
             Next
 
             For Each s As String In Constantes
                 If (Not s.Contains("[")) AndAlso (Not s.Contains("&")) AndAlso (Not String.IsNullOrWhiteSpace(s)) Then
-                    listaParametros.Add("Constantes", $"{s}")
+                    If Not listaParametros.ContainsKey("Constantes") Then listaParametros.Add("Constantes", $"{s}")
                 End If
             Next
 
@@ -162,7 +162,7 @@ Partial Public Class BookEventHandlers
             For Each s As String In VariableEntorno
                 If s.Contains("&") Then
                     Campo = s.Substring(1)
-                    listaParametros.Add("Variable Entorno", $"{Campo}")
+                    If Not listaParametros.ContainsKey("Variable Entorno") Then listaParametros.Add("Variable Entorno", $"{Campo}")
                 End If
             Next
 
@@ -249,7 +249,7 @@ Partial Public Class BookEventHandlers
 
             Parameters = Parameters.Trim()
             For Each s As String In Parameters.Split(" ")
-                If Not s.Contains("[") AndAlso Not s.Contains("]") AndAlso Not s.Contains("&") Then
+                If s <> "" AndAlso Not s.Contains("[") AndAlso Not s.Contains("]") AndAlso Not s.Contains("&") Then
                     Constantes.Add(s.Trim)
                 End If
             Next

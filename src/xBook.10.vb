@@ -53,11 +53,8 @@ Partial Public Class xBook
                        ordendecompra = CType(ClientForm, Object).objDocumentUI.GetFieldValue("OrdendeCompra").ToString.Trim
                        If ordendecompra <> "" Then
                            If ordendecompra <> String.Empty Then
-                               ' Single quotes are doubled for the text form. A numeric order is
-                               ' put in the SQL unquoted, so a value like 123 compares as a
-                               ' number.
-                               Dim ordenTexto As String = ordendecompra.Replace("'", "''")
-                               Dim ordenSql As String = If(IsNumeric(ordendecompra), ordendecompra, "'" & ordenTexto & "'")
+                               ' The order goes in as a text parameter, so it is compared as
+                               ' text with the order column in every query below.
                                Dim iNumDoc As Integer = 0
                                ' A saved receipt keeps its purchase order. The stored order is
                                ' written back to the field, and the receipt is accepted only if
@@ -83,18 +80,17 @@ Partial Public Class xBook
                                    ' receipt that isn't C or F already uses it and an open COM
                                    ' document with the same order also exists. If ExecuteScalar
                                    ' finds no row, it gives Nothing, which becomes 0.
-                                   numeroentrada = EVRERA.DataAccess.SqlHelper.ExecuteScalar(String.Format("select num_doc from INV_DocumentoGeneralENC where OrdenDeCompra = {0} and num_doc > 0 and estatus <>'C' and Estatus <> 'F'", ordenSql), EVRERA.[GLOBAL].CONFIG.SystemConnectionString)
+                                   numeroentrada = EVRERA.DataAccess.SqlHelper.ExecuteScalar("select num_doc from INV_DocumentoGeneralENC where OrdenDeCompra = @orden and num_doc > 0 and estatus <>'C' and Estatus <> 'F'", EVRERA.[GLOBAL].CONFIG.SystemConnectionString, New SqlClient.SqlParameter("@orden", ordendecompra))
                                    If numeroentrada > 0 Then
-                                       If EVRERA.DataAccess.SqlHelper.ExecuteScalar(String.Format("select isnull(count(*),0) from COM_DocumentoGeneralENC where OrdenDeCompra = {0} and isnull(OrdenDeCompra,'') <> '' and Estatus <> 'C' and Estatus <> 'F' ", ordenSql), EVRERA.[GLOBAL].CONFIG.SystemConnectionString) > 0 Then
+                                       If EVRERA.DataAccess.SqlHelper.ExecuteScalar("select isnull(count(*),0) from COM_DocumentoGeneralENC where OrdenDeCompra = @orden and isnull(OrdenDeCompra,'') <> '' and Estatus <> 'C' and Estatus <> 'F' ", EVRERA.[GLOBAL].CONFIG.SystemConnectionString, New SqlClient.SqlParameter("@orden", ordendecompra)) > 0 Then
                                            MsgBox("Orden de Compra ya esta relacionada a una entrada. ")
                                            Return False
                                        End If
                                    End If
                                End If
-                               ' numeroentrada is reused here for the COM document number, and
-                               ' the order is always quoted as text. If no match is found it
-                               ' stays 0.
-                               numeroentrada = EVRERA.DataAccess.SqlHelper.ExecuteScalar(String.Format("select num_doc from COM_DocumentoGeneralENC where OrdenDeCompra = '{0}' and isnull(OrdenDeCompra,'') <> '' and Estatus <> 'C' ", ordenTexto), EVRERA.[GLOBAL].CONFIG.SystemConnectionString)
+                               ' numeroentrada is reused here for the COM document number. If no
+                               ' match is found it stays 0.
+                               numeroentrada = EVRERA.DataAccess.SqlHelper.ExecuteScalar("select num_doc from COM_DocumentoGeneralENC where OrdenDeCompra = @orden and isnull(OrdenDeCompra,'') <> '' and Estatus <> 'C' ", EVRERA.[GLOBAL].CONFIG.SystemConnectionString, New SqlClient.SqlParameter("@orden", ordendecompra))
                                dt = EVRERA.DataAccess.SqlHelper.ExecuteDatatable(String.Format("select estatus from COM_DocumentoGeneralENC where num_doc = {0} and isnull(OrdenDeCompra,'') <> '' and Estatus <> 'C' ", numeroentrada), EVRERA.[GLOBAL].CONFIG.SystemConnectionString)
 
                                If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then

@@ -220,9 +220,9 @@ Partial Public Class xBook
                 suma = 0
                 par = 0
 
-                ' The first two digits must be a number from 1 to 22; 00 and anything from 23 up
-                ' is rejected before the digit sum is taken.
-                If modulo > 0 And modulo < 23 Then
+                ' The first two digits must be a province, a number from 1 to 24; 00 and anything
+                ' from 25 up is rejected before the digit sum is taken.
+                If modulo > 0 And modulo < 25 Then
                     pos = 1
                     Do While pos <= 9
                         ' Digits in odd positions 1, 3, 5, 7 and 9 are doubled, and 9 is

@@ -58,9 +58,11 @@ Partial Public Class xBook
                 Dim cC As New WSConsultaCiudadano.ciudadano
 
                 cC = C.BusquedaPorNui("<CLIENT_ID>", "<AGENCY_ID>", "<SERVICE_USER>", "<SERVICE_PASSWORD>", Cedula)
-                ' The fields are written only when the registry found the cédula.
+                ' The fields are written only when the registry found the cédula; otherwise the
+                ' cédula is refused.
                 If cC.CodigoError <> "000" Then
                     MessageBox.Show("No existe cédula en Registro Civil; o no hay conexión a webService.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    Return False
                 Else
                     Book.objDocumentUI.WriteinHeaderField("nomCompleto", cC.Nombre)
                     Book.objDocumentUI.WriteinHeaderField("fhaNacimiento", cC.FechaNacimiento)

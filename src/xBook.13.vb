@@ -53,9 +53,10 @@ Partial Public Class xBook
         Book.SetNumDocto(1)
 
         ' The document type must be captured before any code can be checked. Returning True
-        ' here leaves the cell as typed.
-        Dim TipoDD = ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString().Trim()
-        If TipoDD = "" Or TipoDD = "0" Then
+        ' here leaves the cell as typed. A form with no objDocumentUI goes on to the message
+        ' below.
+        Dim TipoDD = If(ClientForm.objDocumentUI Is Nothing, "", ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString().Trim())
+        If ClientForm.objDocumentUI IsNot Nothing AndAlso (TipoDD = "" Or TipoDD = "0") Then
             MessageBox.Show("Primero debe capturar Tipo de Documento", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return True
         End If
@@ -198,15 +199,16 @@ Partial Public Class xBook
                                     Else
                                         ' This proposes an average unit cost of total cost
                                         ' over units, rounded to 5 places. For example, 250
-                                        ' over 10 gives 25.
-                                        MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("Exis_TeorC") / Row("Exis_TeorU"), 5)
+                                        ' over 10 gives 25. With no stored units the price is
+                                        ' left as it is.
+                                        If Row("Exis_TeorU") > 0 Then MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("Exis_TeorC") / Row("Exis_TeorU"), 5)
                                         ' Taking the whole available quantity prices the line
-                                        ' as total cost over quantity, unrounded, so the
-                                        ' subtotal equals the stored cost. For example, cost
-                                        ' 100 for 3 units gives 33.33333…, where the rounded
-                                        ' 33.33333 times 3 would give 99.99999.
-                                        If Exist_TeorU = CantidadCapturada Then
-                                            MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = Row("Exis_TeorC") / CantidadCapturada
+                                        ' at the unrounded average, so with nothing held by
+                                        ' this document the subtotal equals the stored cost.
+                                        ' For example, cost 100 for 3 units gives 33.33333…,
+                                        ' where the rounded 33.33333 times 3 would give 99.99999.
+                                        If Exist_TeorU = CantidadCapturada AndAlso Row("Exis_TeorU") > 0 Then
+                                            MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = Row("Exis_TeorC") / Row("Exis_TeorU")
                                         End If
                                         ' Totals are recalculated only when the quantity is
                                         ' accepted.
@@ -317,11 +319,10 @@ Partial Public Class xBook
                                         Dim CantidadDisponibleADevolver As Double = 0.0
                                         Row = Details.Rows(0)
                                         CantidadSalida = Row("Cantidad")
-                                        ' The document number is re-read here without the "0"
-                                        ' default used above, so an empty field makes
-                                        ' Decimal.Parse throw, and the outer Catch returns
-                                        ' False.
-                                        Documento = ValorNumerico(ClientForm.objDocumentUI.GetFieldValue("documento").ToString.Trim)
+                                        ' The document number is re-read here, with the same "0"
+                                        ' default used above for an unsaved document.
+                                        Documento = ClientForm.objDocumentUI.GetFieldValue("documento").ToString.Trim
+                                        Documento = ValorNumerico(If(Documento = "", "0", Documento))
                                         'Verificar cuantos se han regresado y restar a cantidadEntrada
                                         sql = String.Format("SELECT sum(INV_DOCUMENTOGENERALDET.Cantidad) as Cantidad " &
                                                 " FROM INV_DOCUMENTOGENERALENC " &
@@ -400,14 +401,15 @@ Partial Public Class xBook
                                         Dim CantidadDisponibleADevolver As Double = 0.0
                                         Row = Details.Rows(0)
                                         CantidadEntrada = Row("Cantidad")
-                                        Documento = ValorNumerico(ClientForm.objDocumentUI.GetFieldValue("documento").ToString.Trim)
+                                        Documento = ClientForm.objDocumentUI.GetFieldValue("documento").ToString.Trim
+                                        Documento = ValorNumerico(If(Documento = "", "0", Documento))
                                         'Verificar cuantos se han regresado y restar a cantidadEntrada
                                         sql = String.Format("SELECT sum(INV_DOCUMENTOGENERALDET.Cantidad) as Cantidad " &
                                                 " FROM INV_DOCUMENTOGENERALENC " &
                                                 " INNER JOIN  INV_DOCUMENTOGENERALDET ON INV_DOCUMENTOGENERALENC.CVE_ENC = INV_DOCUMENTOGENERALDET.CVE_ENC " &
                                                 " WHERE(INV_DOCUMENTOGENERALENC.DOCDEVOLUCION = {0}) " &
-                                                " and INV_DOCUMENTOGENERALDET.codigo = '{1}' and INV_DOCUMENTOGENERALENC.TipodeDocumento = {2} " &
-                                                " and INV_DOCUMENTOGENERALENC.num_doc > 0 and INV_DOCUMENTOGENERALENC.documento <> {3} ", inttipodoc2.ToString, CodigoSql.ToString, IdDocDev3.ToString, Documento.ToString)
+                                                " and INV_DOCUMENTOGENERALDET.codigo = '{1}' and INV_DOCUMENTOGENERALENC.TipodeDocumento in ({2}) " &
+                                                " and INV_DOCUMENTOGENERALENC.num_doc > 0 and INV_DOCUMENTOGENERALENC.documento <> {3} ", inttipodoc2.ToString, CodigoSql.ToString, IdDocDev3 & "," & IdDocDev4, Documento.ToString)
                                         'CacntidadDocAnt = Cifras del documento en edicion hacia la devolucion
                                         Dim tabla = SqlHelper.ExecuteDatatable(sql, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                                         If Not tabla Is Nothing Then
@@ -421,9 +423,8 @@ Partial Public Class xBook
                                             End If
                                         End If
 
-                                        ' Earlier returns are summed only for document type
-                                        ' IdDocDev3, whether the current type is IdDocDev3 or
-                                        ' IdDocDev4.
+                                        ' Earlier returns of both types, IdDocDev3 and IdDocDev4,
+                                        ' are summed, whichever the current type is.
                                         CantidadDisponibleADevolver = CantidadEntrada - CantidadSalAnt
                                         If CantidadCapturada > CantidadDisponibleADevolver Then
                                             MsgBox(String.Format("Solo se puede regresar {0} articulos.", CantidadDisponibleADevolver.ToString))

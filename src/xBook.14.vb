@@ -199,10 +199,10 @@ Partial Public Class xBook
         Dim objBLL_Book_Document As New CoreFoundation.eBook.BusinessLayer.CLS_Book_Document(New CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook("INV_Config_General"))
         objBLL_Book_Document.SetNumDocto(1)
 
-        Dim strTipodocumento As String = ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString.Trim
         ' With no document type set, the edit is let through with True, so the code stays
-        ' unchecked.
-        If strTipodocumento = "" Or strTipodocumento = "0" Then
+        ' unchecked. A form with no objDocumentUI goes on to the message below.
+        Dim strTipodocumento As String = If(ClientForm.objDocumentUI Is Nothing, "", ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString.Trim)
+        If ClientForm.objDocumentUI IsNot Nothing AndAlso (strTipodocumento = "" Or strTipodocumento = "0") Then
             MessageBox.Show("Primero debe capturar Tipo de Documento", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
             Return True
         End If

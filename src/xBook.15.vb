@@ -101,6 +101,7 @@ Partial Public Class xBook
                             Return True
                         Catch ex As Exception
                             MsgBox($"Inventarios_ValidaUnidadSalida. Error : {ex.Message}")
+                            Return False
                         End Try
                     End If
                 End If
@@ -217,7 +218,8 @@ Partial Public Class xBook
 
             End If
         End If
-        Return False
+        ' A price within the range, or a document that is not an entry, is accepted.
+        Return True
     End Function
 
     Private Shared Function ClaveCorrecta(ByVal ClientForm As Object) As Boolean
@@ -291,7 +293,8 @@ Partial Public Class xBook
 
                                         Try
                                             Dim dbPrecioU As Double
-                                            PrecioMinimo = 0 : PrecioMaximo = 0
+                                            ' A null maximum sets no upper bound.
+                                            PrecioMinimo = 0 : PrecioMaximo = Double.MaxValue
                                             dr = dt.Rows(0)
                                             dbPrecioU = dgv.CurrentRow.Cells("PrecioUnitario").Value
                                             If Not IsDBNull(dr("PrecioMinimo")) Then PrecioMinimo = CType(dr("PrecioMinimo").ToString, Double)

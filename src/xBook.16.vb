@@ -26,7 +26,7 @@ Partial Public Class xBook
                 Return True
             End Try
 
-            If (oStockManagerDS.CurrentRow.Cells("Cantidad").ToString.Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Cantidad").Value)) AndAlso (oStockManagerDS.CurrentRow.Cells("Codigo").ToString.Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Codigo").Value)) Then
+            If (Convert.ToString(oStockManagerDS.CurrentRow.Cells("Cantidad").Value).Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Cantidad").Value)) AndAlso (Convert.ToString(oStockManagerDS.CurrentRow.Cells("Codigo").Value).Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Codigo").Value)) Then
 
                 'Si existe UnidadSalida en el row actual, validarla
 
@@ -69,7 +69,7 @@ Partial Public Class xBook
                 vIVaPorc = 0
                 vIEPSPorc = 0
 
-                If (oStockManagerDS.CurrentRow.Cells("Cantidad").ToString.Trim <> "" AndAlso oStockManagerDS.CurrentRow.Cells("PrecioUnitario").ToString.Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Cantidad").Value) AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("PrecioUnitario").Value)) AndAlso (oStockManagerDS.CurrentRow.Cells("Codigo").ToString.Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Codigo").Value)) Then
+                If (Convert.ToString(oStockManagerDS.CurrentRow.Cells("Cantidad").Value).Trim <> "" AndAlso Convert.ToString(oStockManagerDS.CurrentRow.Cells("PrecioUnitario").Value).Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Cantidad").Value) AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("PrecioUnitario").Value)) AndAlso (Convert.ToString(oStockManagerDS.CurrentRow.Cells("Codigo").Value).Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Codigo").Value)) Then
 
                     If Not Inventarios_ValidaPrecioU(ClientForm, ClaveControl) Then
                         Return False

@@ -61,7 +61,8 @@ Partial Public Class xBook
 
                     Dim Costo As String = SqlHelper.ExecuteScalar(sql.ToString, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
-                    dgrd.CurrentRow.Cells("ValorUnitario").Value = Costo.ToString
+                    ' With no cost row for the key and type, ValorUnitario is left as it is.
+                    If Costo IsNot Nothing Then dgrd.CurrentRow.Cells("ValorUnitario").Value = Costo.ToString
 
                 End If
 

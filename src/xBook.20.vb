@@ -235,14 +235,22 @@ Partial Public Class xBook
                     If Not dtVariables Is Nothing AndAlso dtVariables.Rows.Count > 0 Then
                         Dim Matricula As String = ""
                         Matricula = dtVariables.Rows.Item(0).Item("TextoValue").ToString.Trim
-                        Sender.Editor.Text = Matricula
                         ' The editor receives the stored number and the table keeps the next one:
                         ' a stored "1500" fills the field with 1500 and leaves "1501" for the next
                         ' document. The stored text must parse as a number or CDbl throws and the
-                        ' counter stays unchanged.
-                        SqlHelper.ExecuteNonQuery("UPDATE " + TabEnc & " SET TextoValue = '" & (CDbl(Matricula) + 1) & "'" &
+                        ' counter stays unchanged. The update moves the counter only from the value
+                        ' read, so when another document took that number first, the stored value
+                        ' is read again.
+                        Do While SqlHelper.ExecuteNonQuery("UPDATE " + TabEnc & " SET TextoValue = '" & (CDbl(Matricula) + 1) & "'" &
                               " WHERE (ProgramName = 'Minetra') AND (SectionName = 'Minetra') AND (VariableName = 'Matricula')" &
-                              " And num_Doc > 0", CONFIG.SystemConnectionString)
+                              " And num_Doc > 0 And TextoValue = @leido", CONFIG.SystemConnectionString, New SqlClient.SqlParameter("@leido", dtVariables.Rows.Item(0).Item("TextoValue"))) = 0
+                            dtVariables = SqlHelper.ExecuteDatatable("SELECT *" &
+                                  " FROM " + TabEnc &
+                                  " WHERE (ProgramName = 'Minetra') AND (SectionName = 'Minetra') AND (VariableName = 'Matricula')" &
+                                  " And num_Doc > 0", CONFIG.SystemConnectionString)
+                            Matricula = dtVariables.Rows.Item(0).Item("TextoValue").ToString.Trim
+                        Loop
+                        Sender.Editor.Text = Matricula
                     Else
                         MsgBox("No encuentro variable 'Matricula' en book iProjectVariables")
                     End If

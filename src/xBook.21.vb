@@ -138,7 +138,7 @@ Partial Public Class xBook
 
             Dim cveCtaContable As String = ""
 
-            If Book.HeaderDetail_Editor.objDocumentUI_Det IsNot Nothing Then
+            If Book.HeaderDetail_Editor.objDocumentUI_Enc IsNot Nothing Then
                 cveCtaContable = Book.HeaderDetail_Editor.objDocumentUI_Enc.GetFieldValue("CveBusqueda1").ToString.Trim
             End If
 
@@ -264,7 +264,7 @@ Partial Public Class xBook
                 End Try
                 ListaDePrecio = Book.objDocumentUI.GetFieldValue("ListaPrecios").ToString.Trim
 
-                If Dg_Grid.CurrentRow.Cells("CodigoPrincipal").Value.ToString.Trim <> "" Then
+                If Convert.ToString(Dg_Grid.CurrentRow.Cells("CodigoPrincipal").Value).Trim <> "" Then
                     CodigoPrincipalCell = Dg_Grid.CurrentRow.Cells("CodigoPrincipal").Value.ToString.Trim
                 End If
 

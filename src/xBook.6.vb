@@ -113,7 +113,7 @@ Partial Public Class xBook
         Catch ex As Exception
             ' After any exception the message is shown and the function ends without a Return,
             ' so it yields False, the Boolean default.
-            MessageBox.Show(String.Format("xBook: SINF_Valida_CuentaDepto: " & ex.Message))
+            MessageBox.Show(String.Format("xBook: SINF_Valida_CuentaDepto: {0}", ex.Message))
         End Try
 
     End Function

@@ -64,12 +64,12 @@ Partial Public Class xBook
                                         dblExistencia = dgv.CurrentRow.Cells("Existencia").Value
 
                                         ' When the quantity to supply exceeds stock, the cell is
-                                        ' reset to the requested quantity, not to the stock.
-                                        ' Example: Cantidad 10, Existencia 6, CantSurtir 8 shows
-                                        ' the message and puts 10 back.
+                                        ' reset to the requested quantity, or to the stock when
+                                        ' that is less. Example: Cantidad 10, Existencia 6,
+                                        ' CantSurtir 8 shows the message and puts 6.
                                         If dblCantidadASurtir > dblExistencia Then
                                             MsgBox("La cantidad a surtir no puede ser mayor que la Existencia Actual")
-                                            dgv.CurrentRow.Cells("CantSurtir").Value = dblCantReq
+                                            dgv.CurrentRow.Cells("CantSurtir").Value = Math.Min(dblCantReq, dblExistencia)
                                             Return False
                                         Else
                                             ' With a valid amount the rest goes to the warehouse.

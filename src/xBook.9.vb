@@ -272,14 +272,15 @@ Partial Public Class xBook
                             ' Obtener el precio minimo y maximo definido para el artículo
                             Try
                                 Dim preciomin As Double = 0
-                                Dim preciomax As Double = 0
+                                Dim preciomax As Double = Double.MaxValue
 
                                 Dim fila As DataRow = rango.Rows(0)
                                 ' A blank or non-numeric price throws here. The catch below only
                                 ' shows a message, and the tolerance checks still run.
                                 Dim precioventa As Double = dgDatos.CurrentRow.Cells("PrecioUnitario").Value
 
-                                ' A null bound stays 0.
+                                ' A null minimum stays 0, and a null maximum sets no upper
+                                ' bound.
                                 If Not IsDBNull(fila.Item("PrecioMinimo")) Then
                                     preciomin = fila.Item("PrecioMinimo").ToString
                                 End If

@@ -28,18 +28,17 @@ Partial Public Class xBook
 
 
             Try
-                ' Empty, "0", "FG…" and "GRUPO…" folios are accepted without a lookup. Substring
-                ' throws when the folio is shorter than the prefix, and the catch accepts it too.
-                ' So a folio under five characters that does not start with FG is never looked up.
+                ' Empty, "0", "FG…" and "GRUPO…" folios are accepted without a lookup. Any
+                ' other folio, however short, is looked up.
                 If pcFolio = "" Or pcFolio.Trim = "0" Then
                     Return True
                 End If
 
-                If pcFolio.Substring(0, 2).ToUpper = "FG" Then
+                If pcFolio.ToUpper.StartsWith("FG") Then
                     Return True
                 End If
 
-                If pcFolio.Substring(0, 5).ToUpper = "GRUPO" Then
+                If pcFolio.ToUpper.StartsWith("GRUPO") Then
                     Return True
                 End If
 
@@ -74,9 +73,9 @@ Partial Public Class xBook
             End If
 
             Dim sqlString_sum As String
-            ' Pre-invoices are documents not yet generated. This query always splits off the first
-            ' character, even for a folio starting with a digit.
-            sqlString_sum = String.Format("SELECT top(1) ENC.NUM_DOC, ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) and (ISNULL(ENC.IsGenerated,0) = 0) and (ISNULL(ENC.IsCancelled,0) = 0) and ((ENC.nodeorden = '{2}') or (DET.extranumericodet10 = '{3}' AND DET.OBSERVACIONESDET10 = '{4}')) ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), pcFolio.Substring(1).Replace("'", "''"), pcFolio.Substring(0, 1).Replace("'", "''"))
+            ' Pre-invoices are documents not yet generated. A folio starting with a digit is the
+            ' number alone, with no letter, as a detail row stores it.
+            sqlString_sum = String.Format("SELECT top(1) ENC.NUM_DOC, ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) and (ISNULL(ENC.IsGenerated,0) = 0) and (ISNULL(ENC.IsCancelled,0) = 0) and ((ENC.nodeorden = '{2}') or (DET.extranumericodet10 = '{3}' AND DET.OBSERVACIONESDET10 = '{4}')) ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), If(IsNumeric(pcFolio.Substring(0, 1)), pcFolio, pcFolio.Substring(1)).Replace("'", "''"), If(IsNumeric(pcFolio.Substring(0, 1)), "", pcFolio.Substring(0, 1)).Replace("'", "''"))
 
             Dim dtFactSum As New DataTable
             dtFactSum = SqlHelper.ExecuteDatatable(sqlString_sum, [GLOBAL].CONFIG.SystemConnectionString)
@@ -225,12 +224,11 @@ Partial Public Class xBook
                         If IIf(IsDBNull(myBookDTG.CurrentRow.Cells("Descripcion").Value), "", myBookDTG.CurrentRow.Cells("Descripcion").Value) = "" Then
                             myBookDTG.CurrentRow.Cells("Descripcion").Value = IIf(myBookDTG.CurrentRow.Cells("ObservacionesDet8").Value.ToString.Trim <> "", myBookDTG.CurrentRow.Cells("ObservacionesDet8").Value.ToString.Trim & " - ", "") & pcValoresEn_Prod.Rows(0)("Descripcion").ToString.Trim
                         Else
-                            ' Splitting on "-" drops the old prefix. With no dash the whole text
-                            ' is kept; otherwise only the part between the first and second dash
-                            ' is kept. The current ObservacionesDet8 is then put back in front:
-                            ' "A120 - Cena" with "A123" becomes "A123 - Cena". "Cena - Vino" with
-                            ' no prior prefix keeps only "Vino".
-                            Dim pcDescrip As String() = myBookDTG.CurrentRow.Cells("Descripcion").Value.ToString.Trim.Split("-")
+                            ' Splitting at the first "-" drops the old prefix. With no dash the
+                            ' whole text is kept; otherwise all that follows the first dash is
+                            ' kept. The current ObservacionesDet8 is then put back in front:
+                            ' "A120 - Cena - Vino" with "A123" becomes "A123 - Cena - Vino".
+                            Dim pcDescrip As String() = myBookDTG.CurrentRow.Cells("Descripcion").Value.ToString.Trim.Split(New Char() {"-"c}, 2)
                             If IsNothing(pcDescrip) Then
                                 myBookDTG.CurrentRow.Cells("Descripcion").Value = ""
                             ElseIf pcDescrip.Count = 1 Then

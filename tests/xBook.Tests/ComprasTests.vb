@@ -70,6 +70,8 @@ Public Class ComprasTests
         Assert.Contains("tolerancia: 10%, respecto al último precio: 22", r.Item2.Single)
         forma.BookDataset.dtDet.Rows(0)("PrecioUnitario") = 23
         Assert.True(EnRenglon(forma, "PrecioUnitario", "Compras_ValidaPrecioU").Item1)
+        SqlHelper.ExecuteNonQuery("UPDATE eProduct SET PrecioMaximo = NULL", cadena)
+        Assert.True(EnRenglon(forma, "PrecioUnitario", "Compras_ValidaPrecioU", "No").Item1)
     End Sub
 
     <Fact>
@@ -121,6 +123,9 @@ Public Class ComprasTests
         forma.objDocumentUI.WriteinHeaderField("OrdendeCompra", "501")
         r = Ejecutar(Function() xBook.Validacion_Avanzada_(forma, Campo(forma, "OrdendeCompra"), "Compras_ValidaOrdenCompra"))
         Assert.Contains("No se encuentran datos con la orden de compra: 501", r.Item2.Single)
+        SqlHelper.ExecuteNonQuery("UPDATE COM_DocumentoGeneralENC SET OrdendeCompra = '1,500'", cadena)
+        forma.objDocumentUI.WriteinHeaderField("OrdendeCompra", "1,500")
+        Assert.True(Ejecutar(Function() xBook.Validacion_Avanzada_(forma, Campo(forma, "OrdendeCompra"), "Compras_ValidaOrdenCompra")).Item1)
     End Sub
 
     <Fact>
@@ -129,7 +134,7 @@ Public Class ComprasTests
         Dim r = EnRenglon(forma, "CantSurtir", "Compras_ValidaCantidadASurtir")
         Assert.False(r.Item1)
         Assert.Contains("no puede ser mayor que la Existencia", r.Item2.Single)
-        Assert.Equal(6D, Celda(forma, "CantSurtir"))
+        Assert.Equal(3D, Celda(forma, "CantSurtir"))
         forma.BookDataset.dtDet.Rows(0)("CantSurtir") = 2
         Assert.True(EnRenglon(forma, "CantSurtir", "Compras_ValidaCantidadASurtir").Item1)
         Assert.Equal(4D, Celda(forma, "CantReqAlmacen"))

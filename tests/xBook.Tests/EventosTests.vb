@@ -111,6 +111,8 @@ Public Class EventosTests
         Dim forma = Evento(1)
         Manejar(forma, "integradorocultarcamposconcondicion", "[ESTATUS] = Cancelado [Tarifa] [Empresa]")
         Assert.False(Campo(forma, "Tarifa").Visible)
+        Manejar(forma, "integradorocultarcamposconcondicion", "[ESTATUS] = [Descripcion] Cancelado")
+        Assert.False(Campo(forma, "Descripcion").Visible)
         Manejar(forma, "eventosnetabrireventocancelado", "[ESTATUS] = Cancelado [Tarifa]")
         Assert.True(Campo(forma, "Tarifa").Visible)
         Assert.False(Campo(forma, "Empresa").Visible)
@@ -141,6 +143,8 @@ Public Class EventosTests
         r = Manejar(forma, "eventosnetcancelarevento")
         Assert.False(r.Item1)
         Assert.Contains("no puede ser menor o igual", r.Item2.Single)
+        forma.objDocumentUI.WriteinHeaderField("FHAFIN", "")
+        Assert.False(Manejar(forma, "eventosnetcancelarevento").Item1)
     End Sub
 
     <Fact>
@@ -159,7 +163,8 @@ Public Class EventosTests
         sink.Iniciar()
         SqlHelper.ExecuteNonQuery($"UPDATE dbconfig99 SET SmtpPort = {sink.Puerto}, SmtpLogin = 'eventos@salones.example';" &
                                   "INSERT INTO BANQ_GralConfigENC VALUES (1,22,1,1,'gerente@salones.example','mal correo');" &
-                                  "INSERT INTO eClientENC VALUES (1,25,1,'E1','Empresa Uno');INSERT INTO BANQ_EventoEquipoENC VALUES (1,29,1,1,1500)", cadena)
+                                  "INSERT INTO eClientENC VALUES (1,25,1,'E1','Empresa Uno');INSERT INTO BANQ_EventoEquipoENC VALUES (1,29,1,1,1500);" &
+                                  "INSERT INTO BANQ_ContactosENC (CVE_ENC,CVE_BLOQ,NUM_DOC,IdEvento,Nombre) VALUES (1,26,1,1,NULL)", cadena)
         Dim forma = Evento(1)
         Dim r = Manejar(forma, "eventosnetnotificarcancelacion", respuestas:={"copia@salones.example"})
         Assert.Contains("Notificar cancelación (Copias a correos)", r.Item2.Single)

@@ -52,6 +52,34 @@ Public Class InventariosTests
     End Sub
 
     <Fact>
+    Public Sub ValidaClave_en_documento_guardado_promedia_sobre_la_existencia_guardada()
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO INV_DocumentoGeneralDET (CVE_ENC,NUM_DOC,IDDET,Codigo,Cantidad,PrecioUnitario) VALUES (8,8,2,'A2',3,5)", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        Dim forma = Documento(3, "A1,12,NULL,16", "A2,2,5,16")
+        forma.objDocumentUI.WriteinHeaderField("Documento", "8")
+        Assert.True(EnRenglon(forma, 0, "Codigo", "Inventarios_ValidaClave").Item1)
+        Assert.Equal(25D, CDec(Celda(forma, 0, "PrecioUnitario")))
+        Assert.True(EnRenglon(forma, 1, "Codigo", "Inventarios_ValidaClave").Item1)
+        Assert.Equal(5D, CDec(Celda(forma, 1, "PrecioUnitario")))
+    End Sub
+
+    <Fact>
+    Public Sub Entradas_por_devolucion_en_documento_nuevo_descuentan_lo_ya_devuelto()
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("INSERT INTO INV_TipoDocumentoENC VALUES (3,3,3,4,'Entrada por devolución','E'),(4,3,4,15,'Entrada sin cargo','E');" &
+            "INSERT INTO INV_DocumentoGeneralENC (CVE_ENC,CVE_BLOQ,NUM_DOC,Documento,TipodeDocumento,Estatus,DocDevolucion) VALUES (30,5,30,30,13,'A',NULL),(31,5,31,31,15,'A','30');" &
+            "INSERT INTO INV_DocumentoGeneralDET (CVE_ENC,NUM_DOC,IDDET,Codigo,Cantidad,PrecioUnitario) VALUES (30,30,1,'A1',10,24),(31,31,1,'A1',4,24)", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        Dim forma = Documento(4, "A1,1,NULL,16")
+        forma.objDocumentUI.WriteinHeaderField("DocDevolucion", "8")
+        Assert.True(EnRenglon(forma, 0, "Codigo", "Inventarios_ValidaClave").Item1)
+        Assert.Equal(25D, CDec(Celda(forma, 0, "PrecioUnitario")))
+        forma.objDocumentUI.WriteinHeaderField("TipodeDocumento", "15")
+        forma.objDocumentUI.WriteinHeaderField("DocDevolucion", "30")
+        forma.BookDataset.dtDet.Rows(0)("Cantidad") = 8
+        Dim r = EnRenglon(forma, 0, "Codigo", "Inventarios_ValidaClave")
+        Assert.True(r.Item1)
+        Assert.Contains("Solo se puede regresar 6 articulos", r.Item2.Single)
+    End Sub
+
+    <Fact>
     Public Sub ValidaClave_pide_primero_el_tipo_de_documento()
         Dim forma = Documento(0, "A1,4,NULL,NULL")
         Dim r = EnRenglon(forma, 0, "Codigo", "Inventarios_ValidaClave")
@@ -92,6 +120,9 @@ Public Class InventariosTests
         LORVAVEX.PROCNASA.GLOBAL.gUsuario.Nivel = 2
         Assert.False(EnRenglon(forma, 0, "PrecioUnitario", "Inventarios_ValidaPrecioU", "Yes").Item1)
         LORVAVEX.PROCNASA.GLOBAL.gUsuario.Nivel = 1
+        forma.BookDataset.dtDet.Rows(0)("Codigo") = "A2"
+        forma.BookDataset.dtDet.Rows(0)("PrecioUnitario") = 5
+        Assert.True(EnRenglon(forma, 0, "PrecioUnitario", "Inventarios_ValidaPrecioU", "No").Item1)
     End Sub
 
     <Fact>
@@ -237,6 +268,9 @@ Public Class InventariosTests
         Assert.Equal(12D, CDec(Celda(forma, 1, "PrecioPromedio")))
         Assert.Equal(3, r.Item2.Count)
         Assert.True(BookEventHandlers.ExecuteHandler(forma, "inventariosvalidainventariofisico", "", ""))
+        forma.BookDataset.dtDet.Rows(1)("PrecioPromedio") = DBNull.Value
+        forma.BookDataset.dtDet.Rows(1)("Diferencia") = 3
+        Assert.False(Ejecutar(Function() BookEventHandlers.ExecuteHandler(forma, "inventariosvalidainventariofisico", "", "")).Item1)
         forma.BookDataset.dtDet.Rows(0)("Existencia") = 9
         r = Ejecutar(Function() BookEventHandlers.ExecuteHandler(forma, "inventariosvalidainventariofisico", "", ""))
         Assert.False(r.Item1)
@@ -287,6 +321,9 @@ Public Class InventariosTests
         Assert.Contains("artículo A1 esta en 0", r.Item2.Single)
         forma.BookDataset.dtDet.Rows(0)("PrecioUnitario") = 25
         Assert.True(BookEventHandlers.ExecuteHandler(forma, "inventariosvalidadocumentogeneral", "", ""))
+        forma.objDocumentUI.WriteinHeaderField("TipodeDocumento", "1")
+        forma.objDocumentUI.WriteinHeaderField("OrdendeCompra", "999")
+        Assert.True(Ejecutar(Function() BookEventHandlers.ExecuteHandler(forma, "inventariosvalidadocumentogeneral", "", "")).Item1)
     End Sub
 
     <Fact>

@@ -55,14 +55,18 @@ Public Class VentasTests
     <Fact>
     Public Sub Garberex_folio_de_orden_facturado_o_en_prefactura()
         Sql("INSERT INTO dbEnc60 (CVE_ENC,CVE_BLOQ,NUM_DOC,FolioSerie,FolioNumber,IsGenerated,IsCancelled,NoDeOrden) VALUES (1,60,1,'A',10,1,0,'50001'),(2,60,2,NULL,NULL,0,0,'50002')",
-            "INSERT INTO dbDet60 (CVE_ENC,NUM_DOC,IDDET,ObservacionesDET10,Extranumericodet10) VALUES (1,1,1,'R','7001'),(2,2,1,NULL,NULL)",
-            "INSERT INTO dbDet60 (CVE_ENC,NUM_DOC,IDDET,ClaveProducto,ObservacionesDET8) VALUES (3,0,1,'HAB','R7001'),(3,0,2,'HAB','8001')",
-            "INSERT INTO eProduct (CVE_ENC,CVE_BLOQ,NUM_DOC,Clave,Descripcion) VALUES (1,4,1,'HAB','Habitación')")
+            "INSERT INTO dbDet60 (CVE_ENC,NUM_DOC,IDDET,ObservacionesDET10,Extranumericodet10) VALUES (1,1,1,'R','7001'),(1,1,2,'S','12'),(2,2,1,NULL,NULL),(2,2,2,'','9001')",
+            "INSERT INTO dbDet60 (CVE_ENC,NUM_DOC,IDDET,ClaveProducto,ObservacionesDET8,Descripcion) VALUES (3,0,1,'HAB','R7001',NULL),(3,0,2,'HAB','8001',NULL),(3,0,3,'CEN','8002','X1 - Cena - Vino')",
+            "INSERT INTO eProduct (CVE_ENC,CVE_BLOQ,NUM_DOC,Clave,Descripcion,PrecioDeVenta4) VALUES (1,4,1,'HAB','Habitación','0'),(2,4,2,'CEN','Cena','1')")
         Dim forma = Abrir("FAC_Hilton", 0, "NoDeOrden=50001")
         Dim r = Validar(forma, "Garberex_BuscaFactura", Campo(forma, "NoDeOrden"))
         Assert.False(r.Item1)
         Assert.Contains("ya está facturado en el Folio :  A-10", r.Item2.Single)
         forma.objDocumentUI.WriteinHeaderField("NoDeOrden", "50002")
+        Assert.Contains("ya está en la pre factura :  2", Validar(forma, "Garberex_BuscaFactura", Campo(forma, "NoDeOrden")).Item2.Single)
+        forma.objDocumentUI.WriteinHeaderField("NoDeOrden", "S12")
+        Assert.Contains("ya está facturado en el Folio :  A-10", Validar(forma, "Garberex_BuscaFactura", Campo(forma, "NoDeOrden")).Item2.Single)
+        forma.objDocumentUI.WriteinHeaderField("NoDeOrden", "9001")
         Assert.Contains("ya está en la pre factura :  2", Validar(forma, "Garberex_BuscaFactura", Campo(forma, "NoDeOrden")).Item2.Single)
         forma.objDocumentUI.WriteinHeaderField("NoDeOrden", "50003")
         Assert.True(Validar(forma, "Garberex_BuscaFactura", Campo(forma, "NoDeOrden")).Item1)
@@ -76,6 +80,9 @@ Public Class VentasTests
         Assert.Equal("8001 - Habitación", forma.dgvdetail.Rows(1).Cells("Descripcion").Value)
         Assert.True(Validar(forma, "Garberex_ValidaEditable_Det", forma.dgvdetail).Item1)
         Assert.True(forma.dgvdetail.Rows(1).Cells("Descripcion").ReadOnly)
+        forma.EditarRenglon(2, "ClaveProducto")
+        Assert.True(Validar(forma, "Garberex_ValidaEditable_Det", forma.dgvdetail).Item1)
+        Assert.Equal("8002 - Cena - Vino", forma.dgvdetail.Rows(2).Cells("Descripcion").Value)
         forma.BookDataset.dtDet.Rows(1)("ObservacionesDET8") = DBNull.Value
         r = Validar(forma, "Garberex_BuscaFactura_Det", forma.dgvdetail)
         Assert.True(r.Item1)
@@ -196,6 +203,8 @@ Public Class VentasTests
         Assert.True(BookEventHandlers.ExecuteHandler(forma, "actualizafoliomatricula", "[Matricula]", "[FolioMatricula]"))
         Assert.Equal(15L, CLng(SqlHelper.ExecuteScalar("SELECT FolioMatricula FROM dbEnc80 WHERE NUM_DOC = 5", cadena)))
         Assert.Equal(16L, CLng(SqlHelper.ExecuteScalar("SELECT Folio FROM MATRICULAS", cadena)))
+        Assert.True(Ejecutar(Function() BookEventHandlers.ExecuteHandler(forma, "actualizafoliomatricula", "[Matricula] [Sucursal]", "[FolioMatricula]")).Item1)
+        Assert.Equal(16L, CLng(SqlHelper.ExecuteScalar("SELECT FolioMatricula FROM dbEnc80 WHERE NUM_DOC = 5", cadena)))
     End Sub
 
     <Fact>

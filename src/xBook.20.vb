@@ -228,10 +228,11 @@ Partial Public Class xBook
                 If Not String.IsNullOrEmpty(TabEnc) Then
 
                     Dim dtVariables As DataTable = Nothing
-                    dtVariables = SqlHelper.ExecuteDatatable("SELECT *" &
+                    Dim sqlVariables As String = "SELECT *" &
                                   " FROM " + TabEnc &
                                   " WHERE (ProgramName = 'Minetra') AND (SectionName = 'Minetra') AND (VariableName = 'Matricula')" &
-                                  " And num_Doc > 0", CONFIG.SystemConnectionString)
+                                  " And num_Doc > 0"
+                    dtVariables = SqlHelper.ExecuteDatatable(sqlVariables, CONFIG.SystemConnectionString)
                     If Not dtVariables Is Nothing AndAlso dtVariables.Rows.Count > 0 Then
                         Dim Matricula As String = ""
                         Matricula = dtVariables.Rows.Item(0).Item("TextoValue").ToString.Trim
@@ -244,10 +245,7 @@ Partial Public Class xBook
                         Do While SqlHelper.ExecuteNonQuery("UPDATE " + TabEnc & " SET TextoValue = '" & (CDbl(Matricula) + 1) & "'" &
                               " WHERE (ProgramName = 'Minetra') AND (SectionName = 'Minetra') AND (VariableName = 'Matricula')" &
                               " And num_Doc > 0 And TextoValue = @leido", CONFIG.SystemConnectionString, New SqlClient.SqlParameter("@leido", dtVariables.Rows.Item(0).Item("TextoValue"))) = 0
-                            dtVariables = SqlHelper.ExecuteDatatable("SELECT *" &
-                                  " FROM " + TabEnc &
-                                  " WHERE (ProgramName = 'Minetra') AND (SectionName = 'Minetra') AND (VariableName = 'Matricula')" &
-                                  " And num_Doc > 0", CONFIG.SystemConnectionString)
+                            dtVariables = SqlHelper.ExecuteDatatable(sqlVariables, CONFIG.SystemConnectionString)
                             Matricula = dtVariables.Rows.Item(0).Item("TextoValue").ToString.Trim
                         Loop
                         Sender.Editor.Text = Matricula

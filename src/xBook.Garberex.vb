@@ -52,12 +52,13 @@ Partial Public Class xBook
             Dim mBook As CLS_BookInfo = oBook.GetBook(Book.BookId)
 
             Dim sqlString As String
+            Dim empiezaConDigito As Boolean = IsNumeric(pcFolio.Substring(0, 1))
 
             ' A folio starting with a digit is matched whole against extranumericodet10. Otherwise
             ' its first character must equal OBSERVACIONESDET10 and the rest must equal
             ' extranumericodet10: "A123" matches letter "A" with number "123". nodeorden is always
             ' compared with the whole folio.
-            If IsNumeric(pcFolio.Substring(0, 1)) Then
+            If empiezaConDigito Then
                 sqlString = String.Format("SELECT top(1) ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) AND (ISNULL(ENC.IsGenerated,0) = 1) AND (ISNULL(ENC.IsCancelled,0) = 0) and (ENC.nodeorden = '{2}' or DET.extranumericodet10 = '{3}')  ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), pcFolio.ToString.Replace("'", "''"))
             Else
                 sqlString = String.Format("SELECT top(1) ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) AND (ISNULL(ENC.IsGenerated,0) = 1) AND (ISNULL(ENC.IsCancelled,0) = 0) and ((ENC.nodeorden = '{2}') or (DET.extranumericodet10 = '{3}' AND DET.OBSERVACIONESDET10 = '{4}')) ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), pcFolio.Substring(1).Replace("'", "''"), pcFolio.Substring(0, 1).Replace("'", "''"))
@@ -75,7 +76,7 @@ Partial Public Class xBook
             Dim sqlString_sum As String
             ' Pre-invoices are documents not yet generated. A folio starting with a digit is the
             ' number alone, with no letter, as a detail row stores it.
-            sqlString_sum = String.Format("SELECT top(1) ENC.NUM_DOC, ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) and (ISNULL(ENC.IsGenerated,0) = 0) and (ISNULL(ENC.IsCancelled,0) = 0) and ((ENC.nodeorden = '{2}') or (DET.extranumericodet10 = '{3}' AND DET.OBSERVACIONESDET10 = '{4}')) ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), If(IsNumeric(pcFolio.Substring(0, 1)), pcFolio, pcFolio.Substring(1)).Replace("'", "''"), If(IsNumeric(pcFolio.Substring(0, 1)), "", pcFolio.Substring(0, 1)).Replace("'", "''"))
+            sqlString_sum = String.Format("SELECT top(1) ENC.NUM_DOC, ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) and (ISNULL(ENC.IsGenerated,0) = 0) and (ISNULL(ENC.IsCancelled,0) = 0) and ((ENC.nodeorden = '{2}') or (DET.extranumericodet10 = '{3}' AND DET.OBSERVACIONESDET10 = '{4}')) ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), If(empiezaConDigito, pcFolio, pcFolio.Substring(1)).Replace("'", "''"), If(empiezaConDigito, "", pcFolio.Substring(0, 1)).Replace("'", "''"))
 
             Dim dtFactSum As New DataTable
             dtFactSum = SqlHelper.ExecuteDatatable(sqlString_sum, [GLOBAL].CONFIG.SystemConnectionString)

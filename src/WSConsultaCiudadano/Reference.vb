@@ -1,7 +1,31 @@
-' The generated client pieces of the civil registry service: the message classes of the
-' ConsultaCiudadano contract (src/modMain.vb) and its client, whose endpoint comes from the
+' The generated client pieces of the civil registry service: the ConsultaCiudadano contract,
+' its message classes and its client, whose endpoint comes from the
 ' host program's .config.
 Namespace WSConsultaCiudadano
+
+    ''' <summary>
+    ''' ConfigurationName must match the contract named in the client endpoint configuration.
+    ''' </summary>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),
+     System.ServiceModel.ServiceContractAttribute([Namespace]:="http://www.registrocivil.gob.ec", ConfigurationName:="WSConsultaCiudadano.ConsultaCiudadano")>
+    Public Interface ConsultaCiudadano
+
+        ''' <summary>
+        ''' Action must equal the SOAP action the service expects. ReplyAction "*" accepts any reply
+        ''' action.
+        ''' </summary>
+        <System.ServiceModel.OperationContractAttribute(Action:="http://www.registrocivil.gob.ec/BusquedaPorNuiIndividual", ReplyAction:="*"),
+         System.ServiceModel.XmlSerializerFormatAttribute(SupportFaults:=True)>
+        Function BusquedaPorNuiIndividual(ByVal request As WSConsultaCiudadano.BusquedaPorNuiIndividual) As <System.ServiceModel.MessageParameterAttribute(Name:="return")> WSConsultaCiudadano.BusquedaPorNuiIndividualResponse
+
+        <System.ServiceModel.OperationContractAttribute(Action:="http://www.registrocivil.gob.ec/BusquedaPorNui", ReplyAction:="*"),
+         System.ServiceModel.XmlSerializerFormatAttribute(SupportFaults:=True)>
+        Function BusquedaPorNui(ByVal request As WSConsultaCiudadano.BusquedaPorNui) As <System.ServiceModel.MessageParameterAttribute(Name:="return")> WSConsultaCiudadano.BusquedaPorNuiResponse
+
+        <System.ServiceModel.OperationContractAttribute(Action:="http://www.registrocivil.gob.ec/BusquedaPorNombre", ReplyAction:="*"),
+         System.ServiceModel.XmlSerializerFormatAttribute(SupportFaults:=True)>
+        Function BusquedaPorNombre(ByVal request As WSConsultaCiudadano.BusquedaPorNombre) As <System.ServiceModel.MessageParameterAttribute(Name:="return")> WSConsultaCiudadano.BusquedaPorNombreResponse
+    End Interface
 
     <System.ServiceModel.MessageContractAttribute(WrapperName:="BusquedaPorNuiIndividual", WrapperNamespace:="http://www.registrocivil.gob.ec", IsWrapped:=True)>
     Partial Public Class BusquedaPorNuiIndividual

@@ -118,31 +118,3 @@ Partial Public Class xBook
 #End Region
 
 End Class
-
-Namespace WSConsultaCiudadano
-
-    ''' <summary>
-    ''' ConfigurationName must match the contract named in the client endpoint configuration.
-    ''' </summary>
-    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0"),
-     System.ServiceModel.ServiceContractAttribute([Namespace]:="http://www.registrocivil.gob.ec", ConfigurationName:="WSConsultaCiudadano.ConsultaCiudadano")>
-    Public Interface ConsultaCiudadano
-
-        ''' <summary>
-        ''' Action must equal the SOAP action the service expects. ReplyAction "*" accepts any reply
-        ''' action.
-        ''' </summary>
-        <System.ServiceModel.OperationContractAttribute(Action:="http://www.registrocivil.gob.ec/BusquedaPorNuiIndividual", ReplyAction:="*"),
-         System.ServiceModel.XmlSerializerFormatAttribute(SupportFaults:=True)>
-        Function BusquedaPorNuiIndividual(ByVal request As WSConsultaCiudadano.BusquedaPorNuiIndividual) As <System.ServiceModel.MessageParameterAttribute(Name:="return")> WSConsultaCiudadano.BusquedaPorNuiIndividualResponse
-
-        <System.ServiceModel.OperationContractAttribute(Action:="http://www.registrocivil.gob.ec/BusquedaPorNui", ReplyAction:="*"),
-         System.ServiceModel.XmlSerializerFormatAttribute(SupportFaults:=True)>
-        Function BusquedaPorNui(ByVal request As WSConsultaCiudadano.BusquedaPorNui) As <System.ServiceModel.MessageParameterAttribute(Name:="return")> WSConsultaCiudadano.BusquedaPorNuiResponse
-
-        <System.ServiceModel.OperationContractAttribute(Action:="http://www.registrocivil.gob.ec/BusquedaPorNombre", ReplyAction:="*"),
-         System.ServiceModel.XmlSerializerFormatAttribute(SupportFaults:=True)>
-        Function BusquedaPorNombre(ByVal request As WSConsultaCiudadano.BusquedaPorNombre) As <System.ServiceModel.MessageParameterAttribute(Name:="return")> WSConsultaCiudadano.BusquedaPorNombreResponse
-    End Interface
-
-End Namespace

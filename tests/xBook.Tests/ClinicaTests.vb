@@ -2,7 +2,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
 Imports LORVAVEX.MINETRA.xBook
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>G5 Clínica y Ecuador: patients (SRI identification rules, civil registry), supplier
+''' <summary>Clínica y Ecuador: patients (SRI identification rules, civil registry), supplier
 ''' invoices (book 334) and the journal-detail editor.</summary>
 Public Class ClinicaTests
 

@@ -2,7 +2,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
 Imports LORVAVEX.MINETRA.xBook
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>G3 Compras: purchase orders (type 1), requisitions (2) and purchase receptions (3).</summary>
+''' <summary>Compras: purchase orders (type 1), requisitions (2) and purchase receptions (3).</summary>
 Public Class ComprasTests
 
     Private ReadOnly cadena As String

@@ -2,7 +2,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
 Imports LORVAVEX.MINETRA.xBook
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>G6 Contabilidad: the journal (book ePoliza) and its detail editor, budgets and payments.</summary>
+''' <summary>Contabilidad: the journal (book ePoliza) and its detail editor, budgets and payments.</summary>
 Public Class ContabilidadTests
 
     Private ReadOnly cadena As String

@@ -2,7 +2,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
 Imports LORVAVEX.MINETRA.xBook
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>G4 Eventos y banquetes: event documents (book BANQ_EVENTOS) and their handlers.</summary>
+''' <summary>Eventos y banquetes: event documents (book BANQ_EVENTOS) and their handlers.</summary>
 Public Class EventosTests
 
     Private ReadOnly cadena As String

@@ -1,6 +1,6 @@
 Imports LORVAVEX.MINETRA.xBook
 
-''' <summary>G1 General: the validation rules, field functions and handler of every project.</summary>
+''' <summary>General: the validation rules, field functions and handler of every project.</summary>
 Public Class GeneralTests
 
     Private ReadOnly forma As LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer.BookEditForm

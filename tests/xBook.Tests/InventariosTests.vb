@@ -1,7 +1,7 @@
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
 Imports LORVAVEX.MINETRA.xBook
 
-''' <summary>G2 Inventarios: documents, transfers, physical counts and the product catalogue.</summary>
+''' <summary>Inventarios: documents, transfers, physical counts and the product catalogue.</summary>
 Public Class InventariosTests
 
     Public Sub New()

@@ -2,7 +2,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.PresentationLayer
 Imports LORVAVEX.MINETRA.xBook
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>G7 Facturación, ventas, contratos y otros: book Ventas (dbEnc80) and the clients' own books.</summary>
+''' <summary>Facturación, ventas, contratos y otros: book Ventas (dbEnc80) and the clients' own books.</summary>
 Public Class VentasTests
 
     Private ReadOnly cadena As String

@@ -26,8 +26,7 @@ Partial Public Class BookEventHandlers
                     Dim sCampo As String
                     Dim sFolio As String
                     Dim sQuery As String
-                    Dim SysParameters As New Hashtable
-                    SysParameters = GetParameters(InParameters)
+                    Dim SysParameters As Hashtable = GetParameters(InParameters)
 
                     sCampo = SysParameters("Campos").ToString
 
@@ -49,9 +48,9 @@ Partial Public Class BookEventHandlers
 
                                 iBookId = .BookId
 
-                                Dim geMat As New CLS_Book
+                                Dim objBook As New CLS_Book
 
-                                sTabla = geMat.GetBook(iBookId).HeaderTableName
+                                sTabla = objBook.GetBook(iBookId).HeaderTableName
 
                                 iNumDocIndex = .BookDataset.dtEnc.Rows(0).Item("Num_Doc")
 
@@ -203,10 +202,9 @@ Partial Public Class BookEventHandlers
                 ''Validamos que ya no existan entradas suspendidas
                 Dim existen As Boolean = False
                 Dim squery As String = String.Format("select FueFaltante from com_documentogeneralenc where num_doc>0 and ordendecompra={0} and estatus<>'C'", iOrdendeCompra)
-                Dim dt2 As New DataTable
-                dt2 = SqlHelper.ExecuteDatatable(squery, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
-                If dt2 IsNot Nothing AndAlso dt2.Rows.Count > 0 Then
-                   If dt2.Rows(0).Item(0).ToString() = "S" Then
+                Dim dtFueFaltante As DataTable = SqlHelper.ExecuteDatatable(squery, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                If dtFueFaltante IsNot Nothing AndAlso dtFueFaltante.Rows.Count > 0 Then
+                   If dtFueFaltante.Rows(0).Item(0).ToString() = "S" Then
                     existen = True
                    End If
                 End If
@@ -224,8 +222,7 @@ Partial Public Class BookEventHandlers
         Try
             Dim sOrdendeCompra As String = eBookForm.objDocumentUI.GetFieldValue("OrdendeCompra").ToString.Trim
             If sOrdendeCompra <> String.Empty AndAlso sOrdendeCompra <> "" Then
-                Dim dt As New DataTable
-                dt = SqlHelper.ExecuteDatatable(String.Format("select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'COM_DocumentoGeneral' and bloq.estatus = 'A' and bloq.fol_init > 0;"), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'COM_DocumentoGeneral' and bloq.estatus = 'A' and bloq.fol_init > 0;"), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 AndAlso dt.Rows(0).Item("TAB_ENC").ToString.Trim() <> String.Empty Then
                     Dim inumdoc As Integer = SqlHelper.ExecuteScalar(String.Format("select num_doc from COM_DocumentoGeneralENC where OrdenDeCompra = '{0}' and isnull(OrdenDeCompra,'') <> '' and Estatus <> 'C' ", sOrdendeCompra.Replace("'", "''")), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                     SqlHelper.ExecuteNonQuery(String.Format("update COM_DocumentoGeneralENC set Estatus='A', ProcesadaOC='S' where Estatus <> 'F' and num_doc > 0 and num_doc= {0}", inumdoc), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
@@ -245,10 +242,10 @@ Partial Public Class BookEventHandlers
             'Obtenemos la serie de la nota del menú
             Dim SerieNC As String
             Dim NumDocto As String
-            Dim TOTALapagarMell As String
+            Dim TotalAPagar As String
             SerieNC = eBookForm.objDocumentUI.GetFieldValue("Observaciones8").ToString.Trim
             NumDocto = eBookForm.objDocumentUI.GetFieldValue("Extranumerico4").ToString.Trim
-            TOTALapagarMell = eBookForm.objDocumentUI.GetFieldValue("TotalAPagar").ToString.Trim
+            TotalAPagar = eBookForm.objDocumentUI.GetFieldValue("TotalAPagar").ToString.Trim
 
             'Verificamos la serie y el numero del documento
             If Not eBookForm Is Nothing AndAlso (IsNumeric(NumDocto) And SerieNC <> "") Then
@@ -261,7 +258,7 @@ Partial Public Class BookEventHandlers
                 Dim dtTOTALFAC As DataTable
                 dtTOTALFAC = SqlHelper.ExecuteDatatable(String.Format("select TotalAPagar from {0} WHERE FOLIOSERIE = '{1}' AND FOLIONUMBER ={2} AND ISGENERATED = 1 AND ISCANCELLED = 0", dtFAC.Rows(0).Item("TAB_ENC").ToString(), SerieNC.Replace("'", "''"), NumDocto), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
-                If TOTALapagarMell > dtTOTALFAC.Rows(0).Item("TotalAPagar") Then
+                If TotalAPagar > dtTOTALFAC.Rows(0).Item("TotalAPagar") Then
                     GarberexValidaNotaCredito = False
                     MessageBox.Show(String.Format("El Total de esta nota es mayor a la Factura {0}-{1} : ${2} ", SerieNC, NumDocto, dtTOTALFAC.Rows(0).Item("TotalAPagar").ToString()))
                 End If

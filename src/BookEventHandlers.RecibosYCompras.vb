@@ -97,7 +97,7 @@ Partial Public Class BookEventHandlers
     Public Shared Sub ComprasDisableEditControls(ByVal eBookForm As Object)
         Try
             Dim edo_reg As String = eBookForm.objDocumentUI.GetFieldValue("Estatus").ToString.Trim
-            Dim pr_com As String = eBookForm.objDocumentUI.GetFieldValue("DoctoOrigen").ToString.Trim
+            Dim DoctoOrigen As String = eBookForm.objDocumentUI.GetFieldValue("DoctoOrigen").ToString.Trim
 
 
             If eBookForm IsNot Nothing Then
@@ -110,8 +110,8 @@ Partial Public Class BookEventHandlers
             End If
 
             Dim txtcod As String
-            Dim narch As New DataTable
-            Dim ServArch As New DataTable
+            Dim dtTablaProducto As DataTable
+            Dim dtProducto As DataTable
 
             Dim tpdoct As String
             tpdoct = eBookForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString.Trim
@@ -122,25 +122,24 @@ Partial Public Class BookEventHandlers
 
             If Not CFG.dtEnc Is Nothing AndAlso CFG.dtEnc.Rows.Count > 0 AndAlso CFG.dtEnc.Rows(0)("ID_RC") = tpdoct Then
 
-                Dim dt As New DataGridView
-                dt = eBookForm.dgvdetail
+                Dim dgv As DataGridView = eBookForm.dgvdetail
 
                 ' The order matters. This turns off adding and deleting rows, but the next
                 ' block turns them back on when DoctoOrigen is "0".
-                If dt.Columns("CantAutCompra").Visible Then
-                    dt.ColumnHeadersHeight = 33
+                If dgv.Columns("CantAutCompra").Visible Then
+                    dgv.ColumnHeadersHeight = 33
 
-                    dt.AllowUserToAddRows = False
-                    dt.AllowUserToDeleteRows = False
+                    dgv.AllowUserToAddRows = False
+                    dgv.AllowUserToDeleteRows = False
                 End If
 
 
-                If pr_com = "0" Then
+                If DoctoOrigen = "0" Then
 
-                    dt.AllowUserToAddRows = True
-                    dt.AllowUserToDeleteRows = True
-                    dt.Columns("Cantidad").Visible = False
-                    dt.ColumnHeadersHeight = 33
+                    dgv.AllowUserToAddRows = True
+                    dgv.AllowUserToDeleteRows = True
+                    dgv.Columns("Cantidad").Visible = False
+                    dgv.ColumnHeadersHeight = 33
 
                     With eBookForm
                         .objDocumentUI.ChangeDetailFieldReadOnlyProperty("Codigo", False)
@@ -155,16 +154,16 @@ Partial Public Class BookEventHandlers
                 ' An empty filter returns all current rows in table order, excluding deleted
                 ' ones. The i-th row is paired with grid row i, so the grid must show the
                 ' table unsorted and unfiltered.
-                Dim rs() As DataRow = CType(dt.DataSource, DataTable).Select("", "", DataViewRowState.CurrentRows)
+                Dim rs() As DataRow = CType(dgv.DataSource, DataTable).Select("", "", DataViewRowState.CurrentRows)
 
                 If rs IsNot Nothing AndAlso rs.Length > 0 Then
                     Dim i As Integer = 0
                     For Each fila As DataRow In rs
                         ' An authorized row locks its quantity, supplier reference and price
                         ' cells. DBNull counts as not authorized.
-                        dt.Rows(i).Cells("CantAutCompra").ReadOnly = IIf(IsDBNull(fila("Autorizado")), False, fila("Autorizado"))
-                        dt.Rows(i).Cells("FolioProveedor").ReadOnly = IIf(IsDBNull(fila("Autorizado")), False, fila("Autorizado"))
-                        dt.Rows(i).Cells("PrecioUnitario").ReadOnly = IIf(IsDBNull(fila("Autorizado")), False, fila("Autorizado"))
+                        dgv.Rows(i).Cells("CantAutCompra").ReadOnly = IIf(IsDBNull(fila("Autorizado")), False, fila("Autorizado"))
+                        dgv.Rows(i).Cells("FolioProveedor").ReadOnly = IIf(IsDBNull(fila("Autorizado")), False, fila("Autorizado"))
+                        dgv.Rows(i).Cells("PrecioUnitario").ReadOnly = IIf(IsDBNull(fila("Autorizado")), False, fila("Autorizado"))
                         i = i + 1
                         ' A stored "0" is cleared to DBNull so the cell shows empty instead of
                         ' zero.
@@ -177,24 +176,24 @@ Partial Public Class BookEventHandlers
 
                             ' The header table of the active eProduct block is read again for
                             ' every row. Rows(0) requires at least one such block.
-                            narch = SqlHelper.ExecuteDatatable("select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'eProduct' and bloq.estatus = 'A' and bloq.fol_init > 0;", [GLOBAL].CONFIG.SystemConnectionString)
+                            dtTablaProducto = SqlHelper.ExecuteDatatable("select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'eProduct' and bloq.estatus = 'A' and bloq.fol_init > 0;", [GLOBAL].CONFIG.SystemConnectionString)
                             ' Single quotes in the product code are doubled so the code stays
                             ' inside the SQL literal.
-                            ServArch = SqlHelper.ExecuteDatatable(String.Format("select * from {0} where num_doc > 0 and CLAVE = '{1}';", narch.Rows(0)("TAB_ENC").ToString.Trim, txtcod.Replace("'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
+                            dtProducto = SqlHelper.ExecuteDatatable(String.Format("select * from {0} where num_doc > 0 and CLAVE = '{1}';", dtTablaProducto.Rows(0)("TAB_ENC").ToString.Trim, txtcod.Replace("'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
 
-                            If ServArch IsNot Nothing AndAlso ServArch.Rows.Count > 0 Then
+                            If dtProducto IsNot Nothing AndAlso dtProducto.Rows.Count > 0 Then
                                 'si NO tiene impuesto asignado entonces debe tomar la tasa de impuesto predeterminada
                                 If fila("PorcIVA") = 0 Then
-                                    If Not IsDBNull(ServArch.Rows(0)("Impuesto")) Then
-                                        fila("PorcIVA") = CDbl(ServArch.Rows(0)("Impuesto").ToString)
+                                    If Not IsDBNull(dtProducto.Rows(0)("Impuesto")) Then
+                                        fila("PorcIVA") = CDbl(dtProducto.Rows(0)("Impuesto").ToString)
                                     Else
                                         fila("PorcIVA") = 0
                                     End If
                                 End If
 
                                 If fila("PorcIEPS") = 0 Then
-                                    If Not IsDBNull(ServArch.Rows(0)("IEPS")) Then
-                                        fila("PorcIEPS") = CDbl(ServArch.Rows(0)("IEPS").ToString)
+                                    If Not IsDBNull(dtProducto.Rows(0)("IEPS")) Then
+                                        fila("PorcIEPS") = CDbl(dtProducto.Rows(0)("IEPS").ToString)
                                     Else
                                         fila("PorcIEPS") = 0
                                     End If
@@ -209,46 +208,45 @@ Partial Public Class BookEventHandlers
 
             If Not CFG.dtEnc Is Nothing AndAlso CFG.dtEnc.Rows.Count > 0 AndAlso CFG.dtEnc.Rows(0)("ID_REQ") = tpdoct Then
 
-                Dim dt As New DataGridView
-                dt = eBookForm.dgvdetail
+                Dim dgv As DataGridView = eBookForm.dgvdetail
 
-                If dt.Columns("CantSurtir").Visible Then
-                    dt.ColumnHeadersHeight = 33
+                If dgv.Columns("CantSurtir").Visible Then
+                    dgv.ColumnHeadersHeight = 33
 
-                    dt.AllowUserToAddRows = False
-                    dt.AllowUserToDeleteRows = False
+                    dgv.AllowUserToAddRows = False
+                    dgv.AllowUserToDeleteRows = False
 
                     ' Stock figures are refreshed only when the status is "PS" and the
                     ' CantSurtir column is visible.
                     If edo_reg = "PS" Then
-                        Dim rs() As DataRow = CType(dt.DataSource, DataTable).Select("", "", DataViewRowState.CurrentRows)
+                        Dim rs() As DataRow = CType(dgv.DataSource, DataTable).Select("", "", DataViewRowState.CurrentRows)
 
                         If rs IsNot Nothing AndAlso rs.Length > 0 Then
                             For Each fila As DataRow In rs
                                 If fila("FolioProveedor").ToString = "0" Then fila("FolioProveedor") = DBNull.Value
 
                                 txtcod = fila("Codigo").ToString
-                                narch = SqlHelper.ExecuteDatatable("select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'eProduct' and bloq.estatus = 'A' and bloq.fol_init > 0;", [GLOBAL].CONFIG.SystemConnectionString)
-                                ServArch = SqlHelper.ExecuteDatatable(String.Format("select * from {0} where num_doc > 0 and CLAVE = '{1}';", narch.Rows(0)("TAB_ENC").ToString.Trim, txtcod.Replace("'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
+                                dtTablaProducto = SqlHelper.ExecuteDatatable("select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'eProduct' and bloq.estatus = 'A' and bloq.fol_init > 0;", [GLOBAL].CONFIG.SystemConnectionString)
+                                dtProducto = SqlHelper.ExecuteDatatable(String.Format("select * from {0} where num_doc > 0 and CLAVE = '{1}';", dtTablaProducto.Rows(0)("TAB_ENC").ToString.Trim, txtcod.Replace("'", "''")), [GLOBAL].CONFIG.SystemConnectionString)
 
-                                If ServArch IsNot Nothing AndAlso ServArch.Rows.Count > 0 Then
+                                If dtProducto IsNot Nothing AndAlso dtProducto.Rows.Count > 0 Then
                                     ' Unlike the tax rates, Existencia, Minimo and Maximo are
                                     ' always overwritten from the catalog, and a null catalog
                                     ' value becomes 0.
-                                    If Not IsDBNull(ServArch.Rows(0)("exis_teoru")) Then
-                                        fila("Existencia") = CDbl(ServArch.Rows(0)("exis_teoru").ToString)
+                                    If Not IsDBNull(dtProducto.Rows(0)("exis_teoru")) Then
+                                        fila("Existencia") = CDbl(dtProducto.Rows(0)("exis_teoru").ToString)
                                     Else
                                         fila("Existencia") = 0
                                     End If
 
-                                    If Not IsDBNull(ServArch.Rows(0)("CantidadMinima")) Then
-                                        fila("Minimo") = CDbl(ServArch.Rows(0)("CantidadMinima").ToString)
+                                    If Not IsDBNull(dtProducto.Rows(0)("CantidadMinima")) Then
+                                        fila("Minimo") = CDbl(dtProducto.Rows(0)("CantidadMinima").ToString)
                                     Else
                                         fila("Minimo") = 0
                                     End If
 
-                                    If Not IsDBNull(ServArch.Rows(0)("CantidadMaxima")) Then
-                                        fila("Maximo") = CDbl(ServArch.Rows(0)("CantidadMaxima").ToString)
+                                    If Not IsDBNull(dtProducto.Rows(0)("CantidadMaxima")) Then
+                                        fila("Maximo") = CDbl(dtProducto.Rows(0)("CantidadMaxima").ToString)
                                     Else
                                         fila("Maximo") = 0
                                     End If
@@ -262,17 +260,16 @@ Partial Public Class BookEventHandlers
 
             If Not CFG.dtEnc Is Nothing AndAlso CFG.dtEnc.Rows.Count > 0 AndAlso CFG.dtEnc.Rows(0)("ID_OC") = tpdoct Then
 
-                Dim dt As New DataGridView
-                dt = eBookForm.dgvdetail
+                Dim dgv As DataGridView = eBookForm.dgvdetail
 
                 ' CantFaltante is shown for status "F" but never hidden again here for other
                 ' statuses.
                 If edo_reg = "F" Then
-                    dt.Columns("CantFaltante").Visible = True
-                    dt.ColumnHeadersHeight = 33
+                    dgv.Columns("CantFaltante").Visible = True
+                    dgv.ColumnHeadersHeight = 33
                 End If
 
-                Dim rs() As DataRow = CType(dt.DataSource, DataTable).Select("", "", DataViewRowState.CurrentRows)
+                Dim rs() As DataRow = CType(dgv.DataSource, DataTable).Select("", "", DataViewRowState.CurrentRows)
 
                 If rs IsNot Nothing AndAlso rs.Length > 0 Then
                     For Each fila As DataRow In rs

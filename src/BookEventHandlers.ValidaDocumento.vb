@@ -26,16 +26,16 @@ Partial Public Class BookEventHandlers
                 MessageBox.Show("El documento no puede ser guardado sin haber capturado un detalle.")
                 Return False
             End If
-            Dim OrdenCompra As String = CStr(eBookForm.objDocumentUI.GetFieldValue("OrdendeCompra").ToString.Trim)
+            Dim OrdenCompra As String = eBookForm.objDocumentUI.GetFieldValue("OrdendeCompra").ToString.Trim
             ' Document 1 of INV_Config_General is read as a configuration record. Its header
             ' row holds the type IDs compared below.
-            Dim objB As New CLS_Book_Document(New CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook("INV_Config_General"))
-            objB.SetNumDocto(1)
+            Dim objConfig As New CLS_Book_Document(New CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook("INV_Config_General"))
+            objConfig.SetNumDocto(1)
             Dim TipoDoc As Integer = CInt(eBookForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString.Trim)
-            If objB.dtEnc IsNot Nothing AndAlso objB.dtEnc.Rows.Count > 0 Then
+            If objConfig.dtEnc IsNot Nothing AndAlso objConfig.dtEnc.Rows.Count > 0 Then
                 ' Only document types matching ID_EDI or ID_EC go through purchase order
                 ' reconciliation. All other types go straight to the unit and price checks.
-                If TipoDoc.ToString = objB.dtEnc.Rows(0)("ID_EDI") OrElse TipoDoc.ToString = objB.dtEnc.Rows(0)("ID_EC") Then
+                If TipoDoc.ToString = objConfig.dtEnc.Rows(0)("ID_EDI") OrElse TipoDoc.ToString = objConfig.dtEnc.Rows(0)("ID_EC") Then
                     Dim sHdr As String = Functions.GetHeaderTableName("COM_DocumentoGeneral")
                     If OrdenCompra.Length > 0 AndAlso Not String.IsNullOrEmpty(sHdr) Then
                         ' Single quotes are doubled so the order number stays inside the SQL
@@ -52,11 +52,10 @@ Partial Public Class BookEventHandlers
                                 ' This counts other live inventory documents (num_doc > 0,
                                 ' non-empty order, status not 'C') that carry this purchase
                                 ' order number.
-                                Dim existentfalsa As Integer = SqlHelper.ExecuteScalar(String.Format("select count(*) from INV_DocumentoGeneralENC where num_doc>0 and OrdendeCompra='{0}' and isnull(OrdendeCompra,'')<>'' and Estatus <> 'C';", OrdenCompra.Replace("'", "''"), nDoctoActual), CONFIG.SystemConnectionString)
-                                If existentfalsa > 0 Then
+                                Dim existentes As Integer = SqlHelper.ExecuteScalar(String.Format("select count(*) from INV_DocumentoGeneralENC where num_doc>0 and OrdendeCompra='{0}' and isnull(OrdendeCompra,'')<>'' and Estatus <> 'C';", OrdenCompra.Replace("'", "''"), nDoctoActual), CONFIG.SystemConnectionString)
+                                If existentes > 0 Then
                                     Dim str As String = String.Format("select num_doc from INV_DocumentoGeneralENC where num_doc>0 and OrdendeCompra='{0}' and isnull(OrdendeCompra,'')<>'' and Estatus <> 'C';", OrdenCompra.Replace("'", "''"), nDoctoActual)
-                                    Dim dtOCs As New DataTable
-                                    dtOCs = SqlHelper.ExecuteDatatable(str, CONFIG.SystemConnectionString)
+                                    Dim dtOCs As DataTable = SqlHelper.ExecuteDatatable(str, CONFIG.SystemConnectionString)
                                     Dim Resultado As Boolean = False
                                     ' Resultado becomes True only when the current document is
                                     ' one of those, meaning this is a re-save of the same
@@ -130,13 +129,13 @@ Partial Public Class BookEventHandlers
                                         ' If any order line still has a shortfall, the order
                                         ' is marked F with FueFaltante "S". Otherwise it is
                                         ' marked A.
-                                        Dim lohecho As Boolean = False
+                                        Dim hayFaltante As Boolean = False
                                         For Each rwComp As DataRow In objComBook.dtDet.Rows
                                             If rwComp("CantFaltante") > 0 Then
-                                                lohecho = True
+                                                hayFaltante = True
                                             End If
                                         Next
-                                        If lohecho Then
+                                        If hayFaltante Then
                                             objComBook.dtEnc.Rows(0)("Estatus") = "F"
                                             objComBook.dtEnc.Rows(0)("FueFaltante") = "S"
                                             ' The purchase order is saved here, during
@@ -202,13 +201,13 @@ Partial Public Class BookEventHandlers
                                                 End If
                                             Next
                                         Next
-                                        Dim lohecho As Boolean = False
+                                        Dim hayFaltante As Boolean = False
                                         For Each rwComp As DataRow In objComBook.dtDet.Rows
                                             If rwComp("CantFaltante") > 0 Then
-                                                lohecho = True
+                                                hayFaltante = True
                                             End If
                                         Next
-                                        If lohecho Then
+                                        If hayFaltante Then
                                             objComBook.dtEnc.Rows(0)("Estatus") = "F"
                                             objComBook.dtEnc.Rows(0)("FueFaltante") = "S"
                                             objComBook.Save()
@@ -292,7 +291,7 @@ Partial Public Class BookEventHandlers
             Dim objbook As New CLS_Book_Document(New CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook("COM_Config_General"))
             objbook.SetNumDocto(1)
             Dim TipoDoc As Integer = CInt(eBookForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString.Trim)
-            Dim DocOrigen As String = CStr(eBookForm.objDocumentUI.GetFieldValue("DoctoOrigen").ToString.Trim)
+            Dim DocOrigen As String = eBookForm.objDocumentUI.GetFieldValue("DoctoOrigen").ToString.Trim
             If objbook.dtEnc IsNot Nothing AndAlso objbook.dtEnc.Rows.Count > 0 Then
                 ' For orders, every line must have a non-zero unit price.
                 If TipoDoc.ToString = objbook.dtEnc.Rows(0)("ID_OC") Then

@@ -234,12 +234,12 @@ Partial Public Class BookEventHandlers
 
                 ' Loads general configuration document number 1. Without a header row nothing
                 ' is changed.
-                Dim clsTRUEBook As New CLS_Book_Document(New CLS_Book().GetBook("COM_Config_General"))
-                clsTRUEBook.SetNumDocto(1)
-                If clsTRUEBook.dtEnc IsNot Nothing AndAlso clsTRUEBook.dtEnc.Rows.Count > 0 Then
-                    If clsTRUEBook.dtEnc.Rows(0)("ID_RC") = idrc Then
+                Dim clsConfigGeneral As New CLS_Book_Document(New CLS_Book().GetBook("COM_Config_General"))
+                clsConfigGeneral.SetNumDocto(1)
+                If clsConfigGeneral.dtEnc IsNot Nothing AndAlso clsConfigGeneral.dtEnc.Rows.Count > 0 Then
+                    If clsConfigGeneral.dtEnc.Rows(0)("ID_RC") = idrc Then
                         Dim doc_origen = eBookForm.objDocumentUI.GetFieldValue("DoctoOrigen").ToString().Trim()
-                        Dim dgvdetail As New DataGridView
+                        Dim dgvdetail As DataGridView
                         ' When the order comes from a requisition, quantity is hidden, the
                         ' header row height is set to 33 and Codigo becomes editable.
                         If doc_origen = "0" Then 'Requisicion de compra

@@ -167,13 +167,13 @@ Partial Public Class xBook
                                                    ByVal ClaveControl As Object) As Boolean
         Dim rslt As Boolean = True
         Try
-            Dim tmpBD As String = ""
+            Dim BaseDatos As String = ""
             Dim ListaProyectos As List(Of CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo) = New CoreFoundation.Chk_Net.BusinessLayer.CLS_Project().DeserializeProjects()
 
             For Each CurrentProject As CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo In ListaProyectos
                 If CurrentProject.Id.ToString = ClientForm.objDocumentUI.GetFieldValue("IDAlmacen").ToString.Trim Then
-                    tmpBD = CurrentProject.EbookDatabase
-                    ClientForm.objDocumentUI.WriteinHeaderField("BaseDatos", tmpBD)
+                    BaseDatos = CurrentProject.EbookDatabase
+                    ClientForm.objDocumentUI.WriteinHeaderField("BaseDatos", BaseDatos)
                 End If
             Next
             rslt = True

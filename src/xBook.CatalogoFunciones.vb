@@ -116,51 +116,51 @@ Partial Public Class xBook
 
         ' The generated function reads the TOTALAPAGAR field and writes its amount in words into
         ' the field that triggered it.
-        Dim CodigoFuncionConvierteAMayusculas2 As New Text.StringBuilder
-        CodigoFuncionConvierteAMayusculas2.AppendLine("''' <summary>")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("''' Función que convierte el total a pagar a letras y lo escribe en el campo que manda llamar la funcion especial.")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("''' </summary>")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("''' <param name=""Book"">Formulario de captura.</param>")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("''' <param name=""sender"">Caja de texto en la cual se debe dejar el total en letra.</param>")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("''' <returns>Regresa verdadero si la funcion escribió la cantidad en letra de forma satisfactoria.</returns>")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("''' <remarks></remarks>")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("Public Shared Function TotalAPagarALetra(ByVal Book As Object, ByVal sender As Object) As Boolean")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("   Try")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("      ' objDocumentUI es un objeto en el book que contiene funciones que permite trabajar con los controles de la captura...")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("      If Book.objDocumentUI IsNot Nothing Then")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("         ' Obtenemos los valores del campo donde se encuentra el valor numérico (TOTALAPAGAR)...")
+        Dim CodigoFuncionTotalAPagarALetra As New Text.StringBuilder
+        CodigoFuncionTotalAPagarALetra.AppendLine("''' <summary>")
+        CodigoFuncionTotalAPagarALetra.AppendLine("''' Función que convierte el total a pagar a letras y lo escribe en el campo que manda llamar la funcion especial.")
+        CodigoFuncionTotalAPagarALetra.AppendLine("''' </summary>")
+        CodigoFuncionTotalAPagarALetra.AppendLine("''' <param name=""Book"">Formulario de captura.</param>")
+        CodigoFuncionTotalAPagarALetra.AppendLine("''' <param name=""sender"">Caja de texto en la cual se debe dejar el total en letra.</param>")
+        CodigoFuncionTotalAPagarALetra.AppendLine("''' <returns>Regresa verdadero si la funcion escribió la cantidad en letra de forma satisfactoria.</returns>")
+        CodigoFuncionTotalAPagarALetra.AppendLine("''' <remarks></remarks>")
+        CodigoFuncionTotalAPagarALetra.AppendLine("Public Shared Function TotalAPagarALetra(ByVal Book As Object, ByVal sender As Object) As Boolean")
+        CodigoFuncionTotalAPagarALetra.AppendLine("   Try")
+        CodigoFuncionTotalAPagarALetra.AppendLine("      ' objDocumentUI es un objeto en el book que contiene funciones que permite trabajar con los controles de la captura...")
+        CodigoFuncionTotalAPagarALetra.AppendLine("      If Book.objDocumentUI IsNot Nothing Then")
+        CodigoFuncionTotalAPagarALetra.AppendLine("         ' Obtenemos los valores del campo donde se encuentra el valor numérico (TOTALAPAGAR)...")
         ' The amount is rounded to two decimals before formatting, so the "###,###.00" text always
         ' ends in a separator and exactly two digits.
-        CodigoFuncionConvierteAMayusculas2.AppendLine("         Dim iTotaPagar As Decimal = Math.Round(CDbl(Book.objDocumentUI.GetFieldValue(""TOTALAPAGAR"")), 2)")
+        CodigoFuncionTotalAPagarALetra.AppendLine("         Dim iTotaPagar As Decimal = Math.Round(CDbl(Book.objDocumentUI.GetFieldValue(""TOTALAPAGAR"")), 2)")
         ' Zero and negative totals leave the target field untouched, and the function returns the
         ' default False.
-        CodigoFuncionConvierteAMayusculas2.AppendLine("         If iTotaPagar > 0 Then")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("            ' Obtenemos la parte entera y la parte fraccionaria...")
+        CodigoFuncionTotalAPagarALetra.AppendLine("         If iTotaPagar > 0 Then")
+        CodigoFuncionTotalAPagarALetra.AppendLine("            ' Obtenemos la parte entera y la parte fraccionaria...")
         ' Len and Mid are 1-based. With 1234.55 the formatted text "1,234.55" has length 8, so
         ' Mid(text, 6) returns ".55". This example assumes a period as the decimal separator.
-        CodigoFuncionConvierteAMayusculas2.AppendLine("            Dim largo As Integer = Len(CStr(Format(iTotaPagar, ""###,###.00"")))")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("            Dim decimales As String = Mid(CStr(Format(iTotaPagar, ""###,###.00"")), largo - 2)")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("            ' Obtemnemos la cantidad con letra...")
+        CodigoFuncionTotalAPagarALetra.AppendLine("            Dim largo As Integer = Len(CStr(Format(iTotaPagar, ""###,###.00"")))")
+        CodigoFuncionTotalAPagarALetra.AppendLine("            Dim decimales As String = Mid(CStr(Format(iTotaPagar, ""###,###.00"")), largo - 2)")
+        CodigoFuncionTotalAPagarALetra.AppendLine("            ' Obtemnemos la cantidad con letra...")
         ' The decimal text is converted back to a number before the subtraction, so 1234.55 - .55
         ' gives 1234, which is spelled out. Mid(".55", 2) gives "55", which produces "...
         ' 55/100".
-        CodigoFuncionConvierteAMayusculas2.AppendLine("            Dim sTotaPagar As String = LORVAVEX.PROCNASA.BusinessLayer.CLS_Numeric.Num2Text(iTotaPagar - decimales) & ""  "" & Mid(decimales, Len(decimales) - 1) & ""/100""")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("            If sTotaPagar.Trim <> """" Then")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("               ' Lo escribimos en el campo TOTALCONLETRA...")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("               Book.objDocumentUI.WriteinHeaderField(sender.Field.FieldName, sTotaPagar)")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("               Return True")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("            End If")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("         End If")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("      End If")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("   Catch ex As Exception")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("      MessageBox.Show(String.Format(""TotalAPagarALetra: {0}"", ex.Message))")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("   End Try")
-        CodigoFuncionConvierteAMayusculas2.AppendLine("End Function")
+        CodigoFuncionTotalAPagarALetra.AppendLine("            Dim sTotaPagar As String = LORVAVEX.PROCNASA.BusinessLayer.CLS_Numeric.Num2Text(iTotaPagar - decimales) & ""  "" & Mid(decimales, Len(decimales) - 1) & ""/100""")
+        CodigoFuncionTotalAPagarALetra.AppendLine("            If sTotaPagar.Trim <> """" Then")
+        CodigoFuncionTotalAPagarALetra.AppendLine("               ' Lo escribimos en el campo TOTALCONLETRA...")
+        CodigoFuncionTotalAPagarALetra.AppendLine("               Book.objDocumentUI.WriteinHeaderField(sender.Field.FieldName, sTotaPagar)")
+        CodigoFuncionTotalAPagarALetra.AppendLine("               Return True")
+        CodigoFuncionTotalAPagarALetra.AppendLine("            End If")
+        CodigoFuncionTotalAPagarALetra.AppendLine("         End If")
+        CodigoFuncionTotalAPagarALetra.AppendLine("      End If")
+        CodigoFuncionTotalAPagarALetra.AppendLine("   Catch ex As Exception")
+        CodigoFuncionTotalAPagarALetra.AppendLine("      MessageBox.Show(String.Format(""TotalAPagarALetra: {0}"", ex.Message))")
+        CodigoFuncionTotalAPagarALetra.AppendLine("   End Try")
+        CodigoFuncionTotalAPagarALetra.AppendLine("End Function")
         drValAvanc = dtValAvanc.NewRow
         drValAvanc("ID") = 10
         drValAvanc("NOMBRE") = "TotalAPagarALetra"
         drValAvanc("DESCRIPCION") = "Función que convierte el campo TOTALAPAGAR del book a letra y lo escribe en el campo donde ha configurado esta función."
-        drValAvanc("CODIGO") = CodigoFuncionConvierteAMayusculas2.ToString
+        drValAvanc("CODIGO") = CodigoFuncionTotalAPagarALetra.ToString
         dtValAvanc.Rows.Add(drValAvanc)
 
         ' The generated function copies country and state data from a pre-invoice document into

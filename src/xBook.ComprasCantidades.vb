@@ -201,12 +201,12 @@ Partial Public Class xBook
                 PrecioUnitario = dgv.CurrentRow.Cells("PrecioUnitario").Value
 
                 Dim IVA_Actual As String = ClientForm.objDocumentUI.GetFieldValue("TipodeIVA").ToString.Trim
-                Dim strPorcentajeCly As Double
+                Dim dblPorcTotalIVA As Double
 
                 Try
-                    strPorcentajeCly = ClientForm.objDocumentUI.GetFieldValue("PorcTotalIVA").ToString.Trim
+                    dblPorcTotalIVA = ClientForm.objDocumentUI.GetFieldValue("PorcTotalIVA").ToString.Trim
                 Catch ex As Exception
-                    strPorcentajeCly = 0
+                    dblPorcTotalIVA = 0
                 End Try
 
                 Dim TotalivaActual As Double = 0
@@ -285,7 +285,7 @@ Partial Public Class xBook
                 ' 144. Type 2 uses the sum of line IVA, taken before the discount. Type 3 leaves
                 ' TotalIVA editable and keeps its current value.
                 If IVA_Actual = "1" Then
-                    TotalivaActual = (SubTotal - TotalImpDifIVA) * (strPorcentajeCly / 100)
+                    TotalivaActual = (SubTotal - TotalImpDifIVA) * (dblPorcTotalIVA / 100)
                     ClientForm.objDocumentUI.ChangeHeaderControlReadOnlyProperty("TotalIVA", True)
                 End If
 

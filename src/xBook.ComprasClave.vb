@@ -51,7 +51,7 @@ Partial Public Class xBook
         Dim strTable_Enc As String = ""
 
         Dim objBookDoc As CLS_Book_Document
-        Dim strVT As String = ""
+        Dim strTipoDocumento As String = ""
 
         Try
             ' Anything other than a grid is not validated and passes.
@@ -63,11 +63,11 @@ Partial Public Class xBook
         objBookDoc = New CLS_Book_Document(CType(New CLS_Book().GetBook("COM_Config_General"), CLS_Book))
         objBookDoc.SetNumDocto(1)
 
-        strVT = ClientForm.objDocumentUI.GetFieldValue("TipoDeDocumento").ToString().Trim
+        strTipoDocumento = ClientForm.objDocumentUI.GetFieldValue("TipoDeDocumento").ToString().Trim
 
         ' Without a document type the check stops after the notice and returns True, so the row is
         ' not blocked.
-        If (strVT = "" Or strVT = "0") Then
+        If (strTipoDocumento = "" Or strTipoDocumento = "0") Then
             MessageBox.Show("Primero debe capturar Tipo de Documento", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Compras_ValidaClave = True : Exit Function
         End If
@@ -79,21 +79,18 @@ Partial Public Class xBook
                 Dim strCodigoSql As String = strCodigoArticulo.Replace("'", "''")
 
 
-                Try : Dim fDummy As Double = CDbl(dgvBook.CurrentRow.Cells("Cantidad").Value) : Catch ex As Exception : End Try
-
                 If Not ClientForm.objDocumentUI Is Nothing Then
 
 
-                    Dim strVT2 As String = ClientForm.objDocumentUI.GetFieldValue("TipoDeDocumento").ToString().Trim
-                    Dim strVT3 As String = ClientForm.objDocumentUI.GetFieldValue("Documento").ToString().Trim
+                    Dim strDocumento As String = ClientForm.objDocumentUI.GetFieldValue("Documento").ToString().Trim
 
-                    Dim strFilter As String = String.Format("{0} = '{1}'", "TipoDeDocumento", strVT2.Replace("'", "''"))
+                    Dim strFilter As String = String.Format("{0} = '{1}'", "TipoDeDocumento", strTipoDocumento.Replace("'", "''"))
                     Dim objDoctoProv As CLS_BookDataset = New CLS_BookDataset("COM_TipoDocumento", strFilter)
 
                     Try
                         ' A document type with no row in COM_TipoDocumento rejects the code.
                         If objDoctoProv Is Nothing OrElse objDoctoProv.HeaderTable.Rows.Count <= 0 Then
-                            Throw New Exception(String.Format("No fue posible encontrar el tipo Decimal documento {0}", strVT2))
+                            Throw New Exception(String.Format("No fue posible encontrar el tipo Decimal documento {0}", strTipoDocumento))
                         End If
                     Catch ex As Exception
                         MsgBox(String.Format("Compras_ValidaClave. Error al obtener tipo de documento : {0} Filtro: {1}", ex.Message, strFilter))
@@ -183,13 +180,13 @@ Partial Public Class xBook
                             strSQLQuery = String.Format("select isnull(impuesto,0) from " & strTable_Enc & " where num_doc > 0 and CLAVE = '{0}';", strCodigoSql)
                             douPorcIVA = CDbl(SqlHelper.ExecuteScalar(strSQLQuery, CONFIG.SystemConnectionString))
                         Else
-                            Dim strACC As String = ClientForm.bookId.ToString()
+                            Dim strBookId As String = ClientForm.bookId.ToString()
                             Dim strDetalle As String = String.Empty
 
                             ' For a numbered document the detail table is found from the block of
                             ' this book (bookId), and the stored line is then matched by NUM_DOC
                             ' and IdDet.
-                            strSQLQuery = String.Format("SELECT M.TAB_DET FROM DBMAESTRA M INNER JOIN DBCONF_BLOQ BLOQ ON M.CVE_BLOQ = BLOQ.CVE_BLOQ WHERE BLOQ.CVE_BLOQ = {0} AND BLOQ.ESTATUS = 'A' AND BLOQ.FOL_INIT > 0;", strACC)
+                            strSQLQuery = String.Format("SELECT M.TAB_DET FROM DBMAESTRA M INNER JOIN DBCONF_BLOQ BLOQ ON M.CVE_BLOQ = BLOQ.CVE_BLOQ WHERE BLOQ.CVE_BLOQ = {0} AND BLOQ.ESTATUS = 'A' AND BLOQ.FOL_INIT > 0;", strBookId)
                             Dim dtDet = SqlHelper.ExecuteDatatable(strSQLQuery, CONFIG.SystemConnectionString)
                             If dtDet IsNot Nothing AndAlso dtDet.Rows.Count > 0 AndAlso dtDet.Rows(0)("TAB_DET").ToString().Trim() <> String.Empty Then
                                 strDetalle = dtDet.Rows(0)("TAB_DET").ToString().Trim
@@ -298,14 +295,14 @@ Partial Public Class xBook
         End Try
 
         Try
-            Dim strAC As String = ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString().Trim() '--> Tipo de Documento Nuevo == Tipo De Documento, LA PRIMERA CUENTA. Y ASI EVITAR ERRORES POR EL TDC.
+            Dim strTipoDocumento As String = ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString().Trim() '--> Tipo de Documento Nuevo == Tipo De Documento, LA PRIMERA CUENTA. Y ASI EVITAR ERRORES POR EL TDC.
 
             Dim strCampo As String = ClientForm.objDocumentUI.GetFieldValue("DoctoOrigen").ToString().Trim
 
             Dim objBookDoc As CLS_Book_Document = New CLS_Book_Document(CType(New CLS_Book().GetBook("COM_Config_General"), CLS_Book))
             objBookDoc.SetNumDocto(1)
 
-            If (objBookDoc.dtEnc IsNot Nothing AndAlso objBookDoc.dtEnc.Rows.Count > 0 AndAlso objBookDoc.dtEnc.Rows(0)("ID_RC") = strAC) Then
+            If (objBookDoc.dtEnc IsNot Nothing AndAlso objBookDoc.dtEnc.Rows.Count > 0 AndAlso objBookDoc.dtEnc.Rows(0)("ID_RC") = strTipoDocumento) Then
 
                 If Not String.IsNullOrEmpty(dgvBook.CurrentRow.Cells("CantAutCompra").Value) AndAlso dgvBook.CurrentRow.Cells("CantAutCompra").Value.ToString().Trim <> "" Then
 
@@ -346,12 +343,12 @@ Partial Public Class xBook
         End Try
 
         Try
-            Dim strAC As String = ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString().Trim() '--> Tipo de Documento Nuevo == Tipo De Documento, LA PRIMERA CUENTA. Y ASI EVITAR ERRORES POR EL TDC.
+            Dim strTipoDocumento As String = ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString().Trim() '--> Tipo de Documento Nuevo == Tipo De Documento, LA PRIMERA CUENTA. Y ASI EVITAR ERRORES POR EL TDC.
 
             Dim objBookDoc As CLS_Book_Document = New CLS_Book_Document(CType(New CLS_Book().GetBook("COM_Config_General"), CLS_Book))
             objBookDoc.SetNumDocto(1)
 
-            If (objBookDoc.dtEnc IsNot Nothing AndAlso objBookDoc.dtEnc.Rows.Count > 0 AndAlso objBookDoc.dtEnc.Rows(0)("ID_REQ") = strAC) Then
+            If (objBookDoc.dtEnc IsNot Nothing AndAlso objBookDoc.dtEnc.Rows.Count > 0 AndAlso objBookDoc.dtEnc.Rows(0)("ID_REQ") = strTipoDocumento) Then
                 If dgvBook.Columns("CantSurtir").Visible Then
 
                     '->Cant A Comprar | Cantidad

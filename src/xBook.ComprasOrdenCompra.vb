@@ -22,8 +22,7 @@ Partial Public Class xBook
 	''' Boolean default, False.
 	''' </summary>
 	Private Shared Function Compras_ValidaOrdenCompra(ByVal ClientForm As Object, ByVal ClaveControl As Object) As Boolean
-		Dim dgvd As New DataGridView
-		dgvd = CType(ClientForm, Object).dgvdetail
+		Dim dgvd As DataGridView = ClientForm.dgvdetail
 		Dim numeroentrada As Integer = 0
 		Dim dt As New DataTable
 		Dim estatus As String = ""
@@ -41,7 +40,7 @@ Partial Public Class xBook
                    ' Document 1 of INV_Config_General supplies ID_EC and ID_EDI, the document
                    ' types that need the purchase order check.
                    sBook.SetNumDocto(1)
-                   Dim TipoDocto As String = CType(ClientForm, Object).objDocumentUI.GetFieldValue("TipodeDocumento").ToString.Trim
+                   Dim TipoDocto As String = ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString.Trim
                    ' Without a document type the check can't decide, so it warns the user but
                    ' doesn't block.
                    If TipoDocto = "" Or TipoDocto = "0" Then
@@ -50,7 +49,7 @@ Partial Public Class xBook
                    End If
 
                    If sBook.dtEnc.Rows(0)("ID_EC") = TipoDocto Or sBook.dtEnc.Rows(0)("ID_EDI") = TipoDocto Then
-                       ordendecompra = CType(ClientForm, Object).objDocumentUI.GetFieldValue("OrdendeCompra").ToString.Trim
+                       ordendecompra = ClientForm.objDocumentUI.GetFieldValue("OrdendeCompra").ToString.Trim
                        If ordendecompra <> "" Then
                            If ordendecompra <> String.Empty Then
                                ' The order goes in as a text parameter, so it is compared as
@@ -60,14 +59,14 @@ Partial Public Class xBook
                                ' written back to the field, and the receipt is accepted only if
                                ' the typed value matches it. If no row is found for this num_doc,
                                ' the lookups below still run.
-                               If CType(ClientForm, Object).txtnumdoc.text.trim <> String.Empty Then
+                               If ClientForm.txtnumdoc.text.trim <> String.Empty Then
                                    Dim dtNumDoc As New DataTable
                                    ' Convert.ToInt32 throws on non-numeric text, and the Catch
                                    ' below handles it.
-                                   iNumDoc = Convert.ToInt32(CType(ClientForm, Object).txtnumdoc.text.trim)
+                                   iNumDoc = Convert.ToInt32(ClientForm.txtnumdoc.text.trim)
                                    dtNumDoc = EVRERA.DataAccess.SqlHelper.ExecuteDatatable(String.Format("select isnull(ordendecompra,'') from INV_DocumentoGeneralENC where num_doc= {0}", iNumDoc), EVRERA.[GLOBAL].CONFIG.SystemConnectionString)
                                    If dtNumDoc IsNot Nothing AndAlso dtNumDoc.Rows.Count > 0 Then
-                                       CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("OrdendeCompra", dtNumDoc.Rows(0)(0).ToString)
+                                       ClientForm.objDocumentUI.WriteinHeaderField("OrdendeCompra", dtNumDoc.Rows(0)(0).ToString)
                                        If dtNumDoc.Rows(0)(0).ToString = ordendecompra Then
                                            Return True
                                        Else
@@ -108,51 +107,51 @@ Partial Public Class xBook
                                        ' from the order. The amount fields below are copied only
                                        ' while they still read "0", so values already typed are
                                        ' kept.
-                                       CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("ClaveProveedor", .Item("ClaveProveedor"))
-                                       CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("NombreProveedor", .Item("NombreProveedor"))
-                                       CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("Observaciones1", .Item("Observaciones1"))
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("Descuento").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("Descuento", .Item("Descuento"))
+                                       ClientForm.objDocumentUI.WriteinHeaderField("ClaveProveedor", .Item("ClaveProveedor"))
+                                       ClientForm.objDocumentUI.WriteinHeaderField("NombreProveedor", .Item("NombreProveedor"))
+                                       ClientForm.objDocumentUI.WriteinHeaderField("Observaciones1", .Item("Observaciones1"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("Descuento").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("Descuento", .Item("Descuento"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("TotalDescuentos").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("TotalDescuentos", .Item("TotalDescuentos"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("TotalDescuentos").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("TotalDescuentos", .Item("TotalDescuentos"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("TotalGeneral").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("TotalGeneral", .Item("TotalGeneral"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("TotalGeneral").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("TotalGeneral", .Item("TotalGeneral"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("TotalImpuestos").ToString.Trim = "0" Then
+                                       If ClientForm.objDocumentUI.GetFieldValue("TotalImpuestos").ToString.Trim = "0" Then
                                            ' The header field names differ from the COM columns:
                                            ' TotalImpuestos takes TotalIVA, and PorImpuestos
                                            ' takes PorcTotalIVA.
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("TotalImpuestos", .Item("TotalIVA"))
+                                           ClientForm.objDocumentUI.WriteinHeaderField("TotalImpuestos", .Item("TotalIVA"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("TotalSubTotal").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("TotalSubTotal", .Item("TotalSubTotal"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("TotalSubTotal").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("TotalSubTotal", .Item("TotalSubTotal"))
                                        End If
-                                       CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("TipodeIVA", .Item("TipodeIVA"))
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("RetIVAxArren").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("RetIVAxArren", .Item("RetIVAxArren"))
+                                       ClientForm.objDocumentUI.WriteinHeaderField("TipodeIVA", .Item("TipodeIVA"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("RetIVAxArren").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("RetIVAxArren", .Item("RetIVAxArren"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("RetIVA").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("RetIVA", .Item("RetIVA"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("RetIVA").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("RetIVA", .Item("RetIVA"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("RetISRxArren").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("RetISRxArren", .Item("RetISRxArren"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("RetISRxArren").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("RetISRxArren", .Item("RetISRxArren"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("RetISR").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("RetISR", .Item("RetISR"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("RetISR").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("RetISR", .Item("RetISR"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("RetFlete").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("RetFlete", .Item("RetFlete"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("RetFlete").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("RetFlete", .Item("RetFlete"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("PorImpuestos").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("PorImpuestos", .Item("PorcTotalIVA"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("PorImpuestos").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("PorImpuestos", .Item("PorcTotalIVA"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("IEPS").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("IEPS", .Item("IEPS"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("IEPS").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("IEPS", .Item("IEPS"))
                                        End If
-                                       If CType(ClientForm, Object).objDocumentUI.GetFieldValue("GranTotal").ToString.Trim = "0" Then
-                                           CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("GranTotal", .Item("GranTotal"))
+                                       If ClientForm.objDocumentUI.GetFieldValue("GranTotal").ToString.Trim = "0" Then
+                                           ClientForm.objDocumentUI.WriteinHeaderField("GranTotal", .Item("GranTotal"))
                                        End If
                                    End With
 
@@ -237,11 +236,11 @@ Partial Public Class xBook
                                    Next
 
                                    '---Subtotal
-                                   CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("TotalSubTotal", totalsub)
+                                   ClientForm.objDocumentUI.WriteinHeaderField("TotalSubTotal", totalsub)
                                    '--- tot impuesto
-                                   CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("TotalImpuestos", totalimpsto)
+                                   ClientForm.objDocumentUI.WriteinHeaderField("TotalImpuestos", totalimpsto)
                                    '-- tot ieps
-                                   CType(ClientForm, Object).objDocumentUI.WriteinHeaderField("IEPS", totalIEPS)
+                                   ClientForm.objDocumentUI.WriteinHeaderField("IEPS", totalIEPS)
                                    ' The remaining header totals are recalculated from the values
                                    ' just written.
                                    Inventarios_ValidaTotalesEnc(ClientForm, ClaveControl)

@@ -38,16 +38,16 @@ Partial Public Class xBook
 
                     ' Defaults to "S" when eConfigGral has no row with num_Doc > 0, so the
                     ' category rules still apply then. Only the first config row is read.
-                    Dim L_As_lFuncionamientoPantallaDOS As String = "S"
+                    Dim lFuncionamientoPantallaDOS As String = "S"
                     Dim dt_ConfigGral As DataTable = Nothing
                     dt_ConfigGral = SqlHelper.ExecuteDatatable("SELECT * FROM eConfigGral" & _
                     " WHERE num_Doc > 0", CONFIG.SystemConnectionString)
 
                     If Not dt_ConfigGral Is Nothing AndAlso dt_ConfigGral.Rows.Count > 0 Then
-                        L_As_lFuncionamientoPantallaDOS = dt_ConfigGral.Rows(0)("lFuncionamientoPantallaDOS").ToString.Trim
+                        lFuncionamientoPantallaDOS = dt_ConfigGral.Rows(0)("lFuncionamientoPantallaDOS").ToString.Trim
                     End If
 
-                    If L_As_lFuncionamientoPantallaDOS = "S" Then
+                    If lFuncionamientoPantallaDOS = "S" Then
 
                         'OBTENER VALOR CONFIGURADO DE Categoria De Cuenta, DESDE CATALOGO
                         Dim L_CategoriaCuenta_Cat As String = ""
@@ -97,7 +97,7 @@ Partial Public Class xBook
 
                         End If
 
-                    End If 'L_As_lFuncionamientoPantallaDOS = "S" 
+                    End If 'lFuncionamientoPantallaDOS = "S" 
 
 
                     ' This runs whatever the screen mode is, so the department is set even
@@ -167,7 +167,7 @@ Partial Public Class xBook
             Dim NumReferencia As String = ""
             Dim monto As String = "0"
             ' Taken once here so the payments screen gets the moment of the call.
-            Dim Laf_Now As DateTime = Now
+            Dim FechaActual As DateTime = Now
 
             If Book.HeaderDetail_Editor.objDocumentUI_Det IsNot Nothing Then
                 cveCtaContable = Book.HeaderDetail_Editor.objDocumentUI_Det.GetFieldValue("cveCtaContable").ToString.Trim
@@ -218,7 +218,7 @@ Partial Public Class xBook
 
                         '05-08-16 ABRIRA PANTALLA PAGoS A FACTURAS
                         If monto.ToString.Trim = "" Then monto = "0"
-                        Call frmPagosAfacturas(cveCtaContable, NumReferencia, monto, Laf_Now, True)
+                        Call frmPagosAfacturas(cveCtaContable, NumReferencia, monto, FechaActual, True)
 
                         retVal = True
                         Return retVal

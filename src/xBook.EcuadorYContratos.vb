@@ -27,8 +27,8 @@ Partial Public Class xBook
                 Dim oSerie As String = Book.objDocumentUI.GetFieldValue("Serie").ToString().Trim()
                 If Not String.IsNullOrEmpty(oTipoComprobante) Then
                     Dim eBookID As String = "ecFacturasManuales"
-                    Dim onebcls As New CoreFoundation.eBOOK.BusinessLayer.CLS_Book()
-                    Dim obook = onebcls.GetBook(eBookID)
+                    Dim objBook As New CoreFoundation.eBOOK.BusinessLayer.CLS_Book()
+                    Dim obook = objBook.GetBook(eBookID)
                     If obook IsNot Nothing Then
                         Dim oQuery As String = "SELECT * FROM " & obook.HeaderTableName
                         ' Only the first row with NUM_DOC > 0 is read. The query has no ORDER BY,
@@ -80,7 +80,7 @@ Partial Public Class xBook
                     obook = Nothing
                     ' -- Folio Actual
                     eBookID = "ecFact_Folios"
-                    obook = onebcls.GetBook(eBookID)
+                    obook = objBook.GetBook(eBookID)
                     If obook IsNot Nothing Then
                         Dim oQuery As String = "SELECT * FROM " & obook.HeaderTableName
                         ' Single quotes are doubled so the type and series stay inside the SQL

@@ -18,12 +18,12 @@ Partial Public Class xBook
         Try
             Dim pcFolio As String = CStr(Sender.Editor.Text)
 
-            Dim _axNum_afil As Integer
+            Dim NumDocActual As Integer
 
             Try
-                _axNum_afil = Convert.ToInt32(Book.txtnumdoc.text.trim)
+                NumDocActual = Convert.ToInt32(Book.txtnumdoc.text.trim)
             Catch ex As Exception
-                _axNum_afil = 0
+                NumDocActual = 0
             End Try
 
 
@@ -78,13 +78,12 @@ Partial Public Class xBook
             ' number alone, with no letter, as a detail row stores it.
             sqlString_sum = String.Format("SELECT top(1) ENC.NUM_DOC, ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) and (ISNULL(ENC.IsGenerated,0) = 0) and (ISNULL(ENC.IsCancelled,0) = 0) and ((ENC.nodeorden = '{2}') or (DET.extranumericodet10 = '{3}' AND DET.OBSERVACIONESDET10 = '{4}')) ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), If(empiezaConDigito, pcFolio, pcFolio.Substring(1)).Replace("'", "''"), If(empiezaConDigito, "", pcFolio.Substring(0, 1)).Replace("'", "''"))
 
-            Dim dtFactSum As New DataTable
-            dtFactSum = SqlHelper.ExecuteDatatable(sqlString_sum, [GLOBAL].CONFIG.SystemConnectionString)
+            Dim dtFactSum As DataTable = SqlHelper.ExecuteDatatable(sqlString_sum, [GLOBAL].CONFIG.SystemConnectionString)
 
             ' A pre-invoice holding the folio is allowed only when it is the document now open. A
             ' new or unparseable document number reads as 0, which never equals NUM_DOC because
             ' matches need NUM_DOC above 0.
-            If dtFactSum.Rows.Count > 0 AndAlso _axNum_afil <> Convert.ToInt32(dtFactSum.Rows(0)("NUM_DOC").ToString) Then
+            If dtFactSum.Rows.Count > 0 AndAlso NumDocActual <> Convert.ToInt32(dtFactSum.Rows(0)("NUM_DOC").ToString) Then
                 MessageBox.Show(String.Format("Este folio ya está en la pre factura :  {0}", dtFactSum.Rows(0)("NUM_DOC").ToString))
                 Return False
             End If
@@ -131,11 +130,11 @@ Partial Public Class xBook
 
             Dim pcFolio As String = myBookDTG.CurrentRow.Cells("ExtraNumericoDet10").Value
 
-            Dim _axNum_afil As Integer
+            Dim NumDocActual As Integer
             Try
-                _axNum_afil = Convert.ToInt32(Book.txtnumdoc.text.trim)
+                NumDocActual = Convert.ToInt32(Book.txtnumdoc.text.trim)
             Catch ex As Exception
-                _axNum_afil = 0
+                NumDocActual = 0
             End Try
 
             ' A row with no folio, or only "0", returns before the catalogue fill below runs.
@@ -154,8 +153,7 @@ Partial Public Class xBook
             sqlString = String.Format("SELECT top(1) ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) AND (ISNULL(ENC.IsGenerated,0) = 1) AND (ISNULL(ENC.IsCancelled,0) = 0) and ((ENC.nodeorden = '{2}') or (DET.extranumericodet10 = '{2}' and DET.ObservacionesDET10 = '{3}')) ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), myBookDTG.CurrentRow.Cells("ObservacionesDet10").Value.ToString.Replace("'", "''"))
 
 
-            Dim dtFact As New DataTable
-            dtFact = SqlHelper.ExecuteDatatable(sqlString, [GLOBAL].CONFIG.SystemConnectionString)
+            Dim dtFact As DataTable = SqlHelper.ExecuteDatatable(sqlString, [GLOBAL].CONFIG.SystemConnectionString)
 
             If dtFact.Rows.Count > 0 Then
                 MessageBox.Show(String.Format("Este folio ya está facturado en el Folio :  {0}-{1}", dtFact.Rows(0)("FolioSerie").ToString, dtFact.Rows(0)("FolioNumber").ToString))
@@ -165,10 +163,9 @@ Partial Public Class xBook
             Dim sqlString_sum As String
             sqlString_sum = String.Format("SELECT top(1) ENC.NUM_DOC, ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0)  AND (ISNULL(ENC.IsGenerated,0) = 0) AND (ISNULL(ENC.IsCancelled,0) = 0) and ((ENC.nodeorden = '{2}') or (DET.extranumericodet10 = '{2}' and DET.ObservacionesDET10 = '{3}')) ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), myBookDTG.CurrentRow.Cells("ObservacionesDet10").Value.ToString.Replace("'", "''"))
 
-            Dim dtFactSum As New DataTable
-            dtFactSum = SqlHelper.ExecuteDatatable(sqlString_sum, [GLOBAL].CONFIG.SystemConnectionString)
+            Dim dtFactSum As DataTable = SqlHelper.ExecuteDatatable(sqlString_sum, [GLOBAL].CONFIG.SystemConnectionString)
 
-            If dtFactSum.Rows.Count > 0 AndAlso _axNum_afil <> Convert.ToInt32(dtFactSum.Rows(0)("NUM_DOC").ToString) Then
+            If dtFactSum.Rows.Count > 0 AndAlso NumDocActual <> Convert.ToInt32(dtFactSum.Rows(0)("NUM_DOC").ToString) Then
                 MessageBox.Show(String.Format("Este folio ya está en la Pre Factura :  {0}", dtFactSum.Rows(0)("NUM_DOC").ToString))
                 Return False
             End If

@@ -78,14 +78,14 @@ Partial Public Class xBook
                                                      $" WHERE(INV_DOCUMENTOGENERALENC.Documento = {strDocumento}) " &
                                                      $" and INV_DOCUMENTOGENERALDET.codigo = '{MiCodigo.Replace("'", "''")}' " &
                                                      $" AND INV_DOCUMENTOGENERALENC.TIPODEDOCUMENTO = {strTipoDoctoE} "
-                                            Dim DblExistaReFacturas As Double = CType(SqlHelper.ExecuteScalar(StrSQL, [GLOBAL].CONFIG.SystemConnectionString), Double)
+                                            Dim dblCantidadDocumento As Double = CType(SqlHelper.ExecuteScalar(StrSQL, [GLOBAL].CONFIG.SystemConnectionString), Double)
 
 
                                             StrSQL = $"select isnull(Exis_TeorU,0) as Exis_TeorU from {nombreTabla} where num_doc > 0 and CLAVE = '{MiCodigo.Replace("'", "''")}';"
                                             Dim dblExistencia As Double = SqlHelper.ExecuteScalar(StrSQL, [GLOBAL].CONFIG.SystemConnectionString)
-                                            If Math.Round(CDbl(dgv.CurrentRow.Cells("Cantidad").Value), 4) > Math.Round((dblExistencia + DblExistaReFacturas), 4) Then
-                                                MsgBox($"Solo puede dar salida a {Math.Round(dblExistencia + DblExistaReFacturas, 4)} unidades.")
-                                                dgv.CurrentRow.Cells("Cantidad").Value = dblExistencia + DblExistaReFacturas
+                                            If Math.Round(CDbl(dgv.CurrentRow.Cells("Cantidad").Value), 4) > Math.Round((dblExistencia + dblCantidadDocumento), 4) Then
+                                                MsgBox($"Solo puede dar salida a {Math.Round(dblExistencia + dblCantidadDocumento, 4)} unidades.")
+                                                dgv.CurrentRow.Cells("Cantidad").Value = dblExistencia + dblCantidadDocumento
                                                 Return False
                                             Else
                                                 Return True

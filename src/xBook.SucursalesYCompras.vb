@@ -114,12 +114,12 @@ Partial Public Class xBook
                 ' Only a saved document (number above 0) whose DoctoOrigen is not "0" is checked.
                 ' New documents may set any department.
                 If folioDependiente > 0 And Not DoctoOrigen = "0" Then
-                    Dim utdependiente As New CoreFoundation.eBook.BusinessLayer.CLS_Book_Document(New CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook("COM_DocumentoGeneral"))
-                    utdependiente.SetNumDocto(folioDependiente)
+                    Dim docDependiente As New CoreFoundation.eBook.BusinessLayer.CLS_Book_Document(New CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook("COM_DocumentoGeneral"))
+                    docDependiente.SetNumDocto(folioDependiente)
 
                     ' Si se está modificando el departamento
-                    If Not utdependiente.dtEnc Is Nothing AndAlso utdependiente.dtEnc.Rows.Count > 0 AndAlso utdependiente.dtEnc.Rows(0)("ClaveDepartamen") <> ClaveDepartamen Then
-                        MsgBox("No se puede cambiar el departamento, ya ha sido guardado previamente con el valor " & utdependiente.dtEnc.Rows(0)("ClaveDepartamen"))
+                    If Not docDependiente.dtEnc Is Nothing AndAlso docDependiente.dtEnc.Rows.Count > 0 AndAlso docDependiente.dtEnc.Rows(0)("ClaveDepartamen") <> ClaveDepartamen Then
+                        MsgBox("No se puede cambiar el departamento, ya ha sido guardado previamente con el valor " & docDependiente.dtEnc.Rows(0)("ClaveDepartamen"))
                         Compras_ValidaClaveDepartamento = False
                         Exit Function
                     End If

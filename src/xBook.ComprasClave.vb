@@ -60,7 +60,7 @@ Partial Public Class xBook
             Compras_ValidaClave = True : Exit Function
         End Try
 
-        objBookDoc = New CLS_Book_Document(CType(New CLS_Book().GetBook("COM_Config_General"), CLS_Book))
+        objBookDoc = New CLS_Book_Document(New CLS_Book().GetBook("COM_Config_General"))
         objBookDoc.SetNumDocto(1)
 
         strTipoDocumento = ClientForm.objDocumentUI.GetFieldValue("TipoDeDocumento").ToString().Trim
@@ -299,7 +299,7 @@ Partial Public Class xBook
 
             Dim strCampo As String = ClientForm.objDocumentUI.GetFieldValue("DoctoOrigen").ToString().Trim
 
-            Dim objBookDoc As CLS_Book_Document = New CLS_Book_Document(CType(New CLS_Book().GetBook("COM_Config_General"), CLS_Book))
+            Dim objBookDoc As CLS_Book_Document = New CLS_Book_Document(New CLS_Book().GetBook("COM_Config_General"))
             objBookDoc.SetNumDocto(1)
 
             If (objBookDoc.dtEnc IsNot Nothing AndAlso objBookDoc.dtEnc.Rows.Count > 0 AndAlso objBookDoc.dtEnc.Rows(0)("ID_RC") = strTipoDocumento) Then
@@ -345,7 +345,7 @@ Partial Public Class xBook
         Try
             Dim strTipoDocumento As String = ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString().Trim() '--> Tipo de Documento Nuevo == Tipo De Documento, LA PRIMERA CUENTA. Y ASI EVITAR ERRORES POR EL TDC.
 
-            Dim objBookDoc As CLS_Book_Document = New CLS_Book_Document(CType(New CLS_Book().GetBook("COM_Config_General"), CLS_Book))
+            Dim objBookDoc As CLS_Book_Document = New CLS_Book_Document(New CLS_Book().GetBook("COM_Config_General"))
             objBookDoc.SetNumDocto(1)
 
             If (objBookDoc.dtEnc IsNot Nothing AndAlso objBookDoc.dtEnc.Rows.Count > 0 AndAlso objBookDoc.dtEnc.Rows(0)("ID_REQ") = strTipoDocumento) Then

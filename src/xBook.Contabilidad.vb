@@ -130,9 +130,9 @@ Partial Public Class xBook
             Dim accSysId As Integer = Book.AccountingSystemId
             If accSysId = 0 Then Return True
             Dim mgr = New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_AccountingSystemBAL()
-            Dim eobj = mgr.GetEntityObjects(accSysId)
-            If eobj Is Nothing OrElse eobj.Id = 0 Then Return True
-            If eobj.BookRelacionCuentaDepto <= 0 Then Return True
+            Dim objSistemaContable = mgr.GetEntityObjects(accSysId)
+            If objSistemaContable Is Nothing OrElse objSistemaContable.Id = 0 Then Return True
+            If objSistemaContable.BookRelacionCuentaDepto <= 0 Then Return True
 
             Dim var_CveCta As String = ""
             If Book.HeaderDetail_Editor.objDocumentUI_Det IsNot Nothing Then var_CveCta = Book.HeaderDetail_Editor.objDocumentUI_Det.GetFieldValue("cveCtaContable").ToString.Trim
@@ -143,16 +143,16 @@ Partial Public Class xBook
             If Not String.IsNullOrEmpty(var_CveCta) And Not String.IsNullOrEmpty(var_Depto) Then
 
                 Dim mgr_Book = New CoreFoundation.eBOOK.BusinessLayer.CLS_Book()
-                Dim eobj_Book As CoreFoundation.eBook.EntityObjects.CLS_BookInfo = mgr_Book.GetBook(eobj.BookRelacionCuentaDepto)
+                Dim objBookInfo As CoreFoundation.eBook.EntityObjects.CLS_BookInfo = mgr_Book.GetBook(objSistemaContable.BookRelacionCuentaDepto)
 
                 ' A configured book that cannot be found throws. The Catch shows the message
                 ' and the function returns False.
-                If (eobj_Book Is Nothing OrElse String.IsNullOrEmpty(eobj_Book.HeaderTableName)) Then
+                If (objBookInfo Is Nothing OrElse String.IsNullOrEmpty(objBookInfo.HeaderTableName)) Then
                     Throw New System.Exception("No encontré el book con la relacion Cuenta-Depto")
                 End If
 
                 Dim DtRef As DataTable = Nothing
-                DtRef = SqlHelper.ExecuteDatatable("SELECT * FROM " & eobj_Book.HeaderTableName & _
+                DtRef = SqlHelper.ExecuteDatatable("SELECT * FROM " & objBookInfo.HeaderTableName & _
                                                    " WHERE (CveCtaContable = '" & var_CveCta.Replace("'", "''") & "')" & _
                                                    " And num_Doc > 0", CONFIG.SystemConnectionString)
 
@@ -162,7 +162,7 @@ Partial Public Class xBook
                     var_numDocRef = DtRef.Rows(0)("Num_Doc").ToString.Trim
 
                     Dim DtDet As DataTable = Nothing
-                    DtDet = SqlHelper.ExecuteDatatable("SELECT * FROM " & eobj_Book.DetailTableName & _
+                    DtDet = SqlHelper.ExecuteDatatable("SELECT * FROM " & objBookInfo.DetailTableName & _
                                                        " WHERE (Num_Doc = " & var_numDocRef & ")" & _
                                                        " And num_Doc > 0", CONFIG.SystemConnectionString)
 

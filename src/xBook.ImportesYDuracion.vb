@@ -155,9 +155,9 @@ Partial Public Class xBook
 
             ' A picker not found keeps DateTime.MinValue. An end before the start moves to the
             ' next day, so 22:00 to 02:00 gives 4 hours.
-            Dim HraParaDtPick, HraSaliDtPick As DateTime
+            Dim HraInicioDtPick, HraFinalDtPick As DateTime
             ' DateDiff("h") counts hour boundaries crossed, so 10:50 to 11:10 gives 1.
-            Dim DuracionMin As Integer
+            Dim DuracionHoras As Integer
             Dim ctrl_duracion As Object = Nothing
 
             ' optiene las fechas de los dtpickers
@@ -174,13 +174,13 @@ Partial Public Class xBook
 
                             If FieldName = "HRAINICIO" Then
                                 Try
-                                    HraParaDtPick = CType(ctrl.dtpfield, DateTimePicker).Value
+                                    HraInicioDtPick = CType(ctrl.dtpfield, DateTimePicker).Value
                                 Catch ex As Exception
                                     MessageBox.Show("HRAINI: Error al dar CType: " & ex.Message)
                                 End Try
                             ElseIf FieldName = "HRAFINAL" Then
                                 Try
-                                    HraSaliDtPick = CType(ctrl.dtpfield, DateTimePicker).Value
+                                    HraFinalDtPick = CType(ctrl.dtpfield, DateTimePicker).Value
                                 Catch ex As Exception
                                     MessageBox.Show("HRAFIN: Error al dar CType: " & ex.Message)
                                 End Try
@@ -197,19 +197,19 @@ Partial Public Class xBook
             End If
 
             ' calcula la duracion
-            If HraParaDtPick > HraSaliDtPick Then
-                ' ajusta un dia mas al HraSali
-                HraSaliDtPick = DateAdd(DateInterval.Day, 1, HraSaliDtPick)
+            If HraInicioDtPick > HraFinalDtPick Then
+                ' ajusta un dia mas al HraFinal
+                HraFinalDtPick = DateAdd(DateInterval.Day, 1, HraFinalDtPick)
             End If
 
             ' calcula duracion en horas
-            DuracionMin = CInt(DateDiff("h", HraParaDtPick, HraSaliDtPick))
+            DuracionHoras = CInt(DateDiff("h", HraInicioDtPick, HraFinalDtPick))
 
             ' pone la duracion en el control
             If Not IsNothing(ctrl_duracion) Then
                 ' With no DURACION control nothing is written, but the function still returns
                 ' True.
-                ctrl_duracion.Editor.Text = DuracionMin
+                ctrl_duracion.Editor.Text = DuracionHoras
             End If
 
             Return True

@@ -30,8 +30,8 @@ Partial Public Class xBook
             If dgv.CurrentRow.Cells("Cantidad").Value.ToString.Trim <> "" Then
                 If Not String.IsNullOrEmpty(dgv.CurrentRow.Cells("Codigo").Value) Then
                     If dgv.CurrentRow.Cells("Codigo").Value.ToString.Trim <> "" Then
-                        Dim DOC_SHC As New CLS_Book_Document(CType(New CLS_Book, CLS_Book).GetBook("INV_Config_General"))
-                        DOC_SHC.SetNumDocto(1)
+                        Dim objConfig As New CLS_Book_Document(New CLS_Book().GetBook("INV_Config_General"))
+                        objConfig.SetNumDocto(1)
                         Dim strTipodeDocumento As String = ClientForm.objDocumentUI.GetFieldValue("TipodeDocumento").ToString.Trim
                         If strTipodeDocumento = "" Or strTipodeDocumento = "0" Then
                             MessageBox.Show("Primero debe capturar Tipo de Documento", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -53,7 +53,7 @@ Partial Public Class xBook
                             If MiTipoDoctoEntradaSalida.ToUpper = "S" Then
 
                                 '4. Un impide capturar salidas para los documentos predeterminados de 'Sistema de Compras' y unicamente permite que se capturen salidas de los documentos manuales
-                                Dim intSC As Integer = DOC_SHC.dtEnc.Rows(0).Item("ID_SC")
+                                Dim intSC As Integer = objConfig.dtEnc.Rows(0).Item("ID_SC")
                                 If strTipoDoctoE = intSC Then
                                     '5. El campo [Codigo del artículo] será igual a la Clave del artículo
                                     If Not String.IsNullOrEmpty(dgv.CurrentRow.Cells("Cantidad").Value) Then
@@ -276,9 +276,9 @@ Partial Public Class xBook
 
                     If MiTipoDoctoEntradaSalida IsNot Nothing Then
                         If MiTipoDoctoEntradaSalida.ToUpper.Trim = "E" Then
-                            Dim DOC_SHC As New CLS_Book_Document(CType(New CLS_Book, CLS_Book).GetBook("INV_Config_General"))
-                            DOC_SHC.SetNumDocto(1)
-                            If DOC_SHC.dtEnc.Rows(0).Item("TopeDePrecios") = "S" Then
+                            Dim objConfig As New CLS_Book_Document(New CLS_Book().GetBook("INV_Config_General"))
+                            objConfig.SetNumDocto(1)
+                            If objConfig.dtEnc.Rows(0).Item("TopeDePrecios") = "S" Then
 
 
                                 MensajeError = "select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'eProduct' and bloq.estatus = 'A' and bloq.fol_init > 0;"
@@ -372,10 +372,10 @@ Partial Public Class xBook
                             If MiTipoDoctoEntradaSalida.ToUpper.Trim = "E" Then
                                 If ultPrecio > 0 Then
                                     'igual puede ser compra con descuento
-                                    Dim DOC_SHC As New CLS_Book_Document(CType(New CLS_Book, CLS_Book).GetBook("INV_Config_General"))
-                                    DOC_SHC.SetNumDocto(1)
+                                    Dim objConfig As New CLS_Book_Document(New CLS_Book().GetBook("INV_Config_General"))
+                                    objConfig.SetNumDocto(1)
 
-                                    Dim dblPorcTolerancia As Double = DOC_SHC.dtEnc.Rows(0).Item("PorcTolerancia")
+                                    Dim dblPorcTolerancia As Double = objConfig.dtEnc.Rows(0).Item("PorcTolerancia")
 
                                     Dim dblPrecioDoc As Double = dgv.CurrentRow.Cells("PrecioUnitario").Value
 

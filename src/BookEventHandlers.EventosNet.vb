@@ -96,9 +96,9 @@ Partial Public Class BookEventHandlers
                 Dim strFormaEnterarse As String = String.Empty
                 Dim strTotal As String = String.Empty
 
-                ' error_email stays True while every address is valid. False means the list
+                ' emails_validos stays True while every address is valid. False means the list
                 ' must be corrected.
-                Dim error_email As Boolean = True
+                Dim emails_validos As Boolean = True
                 Dim listEmails_agregrar As New List(Of String)
                 For Each email_ As String In CorreoCancelacionPara.Split(";")
                     If (Not String.IsNullOrEmpty(email_.Trim())) Then
@@ -108,50 +108,50 @@ Partial Public Class BookEventHandlers
                 ' An empty To list counts as invalid, so the user is always asked for
                 ' recipients.
                 If (listEmails_agregrar.Count <= 0) Then
-                    error_email = False
+                    emails_validos = False
                 End If
                 For Each email_ As String In listEmails_agregrar
                     If (String.IsNullOrEmpty(email_.Trim())) Then
-                        error_email = False
+                        emails_validos = False
                     Else
                         If (Not EVRERA.BusinessLayer.CLS_Email.IsValidEmailAddress(email_.Trim())) Then
-                            error_email = False
+                            emails_validos = False
                         End If
                     End If
                 Next
 
-                If (Not error_email) Then
+                If (Not emails_validos) Then
                     ' Cancelling the InputBox returns an empty string. That leaves the list
                     ' empty, so the check below fails and nothing is sent.
                     CorreoCancelacionPara = InputBox("No se encuentran configurados los correos de los destinatarios o algunos no son válidos, verifique que sea correcto:", "Notificar cancelación", CorreoCancelacionPara)
                     listEmails_agregrar.Clear()
-                    error_email = True
+                    emails_validos = True
                     For Each email_ As String In CorreoCancelacionPara.Split(";")
                         If (Not String.IsNullOrEmpty(email_.Trim())) Then
                             listEmails_agregrar.Add(email_.Trim())
                         End If
                     Next
                     If (listEmails_agregrar.Count <= 0) Then
-                        error_email = False
+                        emails_validos = False
                     End If
                     For Each email_ As String In listEmails_agregrar
                         If (String.IsNullOrEmpty(email_.Trim())) Then
-                            error_email = False
+                            emails_validos = False
                         Else
                             If (Not EVRERA.BusinessLayer.CLS_Email.IsValidEmailAddress(email_.Trim())) Then
-                                error_email = False
+                                emails_validos = False
                             End If
                         End If
                     Next
                     ' The To list gets one correction attempt. If it is still invalid, the
                     ' notice is dropped.
-                    If (Not error_email) Then
+                    If (Not emails_validos) Then
                         MessageBox.Show("No se ha notificado la cancelación del evento.")
                         Return
                     End If
                 End If
 
-                Dim error_emailCopia As Boolean = True
+                Dim emailsCopia_validos As Boolean = True
                 Dim listEmailsCopia As New List(Of String)
                 For Each email_ As String In CorreoCancelacionCC.Split(";")
                     If (Not String.IsNullOrEmpty(email_.Trim())) Then
@@ -161,20 +161,20 @@ Partial Public Class BookEventHandlers
                 ' Unlike the To list, an empty CC list is accepted and no prompt is shown.
                 For Each email_ As String In listEmailsCopia
                     If (String.IsNullOrEmpty(email_.Trim())) Then
-                        error_emailCopia = False
+                        emailsCopia_validos = False
                     Else
                         If (Not EVRERA.BusinessLayer.CLS_Email.IsValidEmailAddress(email_.Trim())) Then
-                            error_emailCopia = False
+                            emailsCopia_validos = False
                         End If
                     End If
                 Next
 
-                If (Not error_emailCopia) Then
+                If (Not emailsCopia_validos) Then
                     ' CorreoCancelacionPara is reused here to hold the CC text. The To list
                     ' was already built, so the recipients do not change.
                     CorreoCancelacionPara = InputBox("No se podrá enviar una copia del correo a algunos destinatarios, verifique que sea correcto:", "Notificar cancelación (Copias a correos)", CorreoCancelacionCC)
                     listEmailsCopia.Clear()
-                    error_emailCopia = True
+                    emailsCopia_validos = True
                     For Each email_ As String In CorreoCancelacionPara.Split(";")
                         If (Not String.IsNullOrEmpty(email_.Trim())) Then
                             listEmailsCopia.Add(email_.Trim())
@@ -182,17 +182,17 @@ Partial Public Class BookEventHandlers
                     Next
                     For Each email_ As String In listEmailsCopia
                         If (String.IsNullOrEmpty(email_.Trim())) Then
-                            error_emailCopia = False
+                            emailsCopia_validos = False
                         Else
                             If (Not EVRERA.BusinessLayer.CLS_Email.IsValidEmailAddress(email_.Trim())) Then
-                                error_emailCopia = False
+                                emailsCopia_validos = False
                             End If
                         End If
                     Next
                     ' A CC list that is still invalid never blocks sending. Each bad entry is
                     ' collected and then removed, duplicates included, and the rest are
                     ' copied.
-                    If (Not error_emailCopia) Then
+                    If (Not emailsCopia_validos) Then
                         Dim listEmails_eliminar As New List(Of String)
                         For Each email_ As String In listEmailsCopia
                             If (Not String.IsNullOrEmpty(email_.Trim())) AndAlso (Not EVRERA.BusinessLayer.CLS_Email.IsValidEmailAddress(email_.Trim())) Then
@@ -281,7 +281,7 @@ Partial Public Class BookEventHandlers
                                                    String.Format("isnull((select top 1 isnull(sum(Total),0) from <EVENTOPLATILLO> where NUM_DOC>0 and IdEvento = <IDEVENTO>),0) + {0}", vbCrLf) +
                                                    String.Format("isnull((select top 1 isnull(sum(Total),0) from <EVENTOEQUIPO> where NUM_DOC>0 and IdEvento = <IDEVENTO>),0) + {0}", vbCrLf) +
                                                    String.Format("isnull((select top 1 isnull(NumeroAutos,0) * isnull(Precio,0) from <ESTACIONAMIENTO> where NUM_DOC>0 and IdEvento = <IDEVENTO>),0) {0}", vbCrLf) +
-                                                   String.Format("as Total") +
+                                                   "as Total" +
                                                    "").Replace("<EVENTOS>", objbusiness.GetHeaderTableName("BANQ_EVENTOS")).Replace("<EVENTOBANQUETE>", objbusiness.GetHeaderTableName("BANQ_EventoBanquete")).Replace("<EVENTOPLATILLO>", objbusiness.GetHeaderTableName("BANQ_EventoPlatillo")).Replace("<EVENTOEQUIPO>", objbusiness.GetHeaderTableName("BANQ_EventoEquipo")).Replace("<ESTACIONAMIENTO>", objbusiness.GetHeaderTableName("BANQ_Estacionamiento")).Replace("<IDEVENTO>", IdEvento), connString)
                 ' Total = event Tarifa + banquet, dish and equipment totals + NumeroAutos ×
                 ' Precio of one parking row. Any missing part counts as 0. For example, 5000 +

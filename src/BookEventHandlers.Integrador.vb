@@ -240,10 +240,10 @@ Partial Public Class BookEventHandlers
                             ' The first listed field is only the condition and is never toggled.
                             ' For "[Estatus], [A], [B] = X", Estatus is tested and A and B are
                             ' set.
-                            Dim i As Boolean = True
+                            Dim primero As Boolean = True
                             For Each f As String In fieldList
-                                If i = True Then
-                                    i = False
+                                If primero = True Then
+                                    primero = False
                                 Else
                                     ' Fields are looked up by Name only among the children of the
                                     ' header's first child control. Names that are not found are

@@ -53,11 +53,10 @@ Partial Public Class BookEventHandlers
         Dim grdProductos As DataGridView
         Dim nErrores As Integer = 0
         Dim nAdvertencia As Integer = 0
-        Dim dtDoc As DataTable = New DataTable
         Dim StrSql As String
         Dim strTabla As String
         Dim dPrecioPromedio As Double = 0
-        Dim dffPromValido As Double = 0
+        Dim dDiferencia As Double = 0
 
         Try
             StrSql = "select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'eProduct' and bloq.estatus = 'A' and bloq.fol_init > 0;"
@@ -75,10 +74,10 @@ Partial Public Class BookEventHandlers
                     Dim code As String = row.Item("Articulo").ToString
                     ' Each row is judged on its own values: a DBNull field reads as 0.
                     dPrecioPromedio = If(IsDBNull(row("PrecioPromedio")), 0, CDbl(row("PrecioPromedio")))
-                    dffPromValido = If(IsDBNull(row("Diferencia")), 0, CDbl(row("Diferencia")))
+                    dDiferencia = If(IsDBNull(row("Diferencia")), 0, CDbl(row("Diferencia")))
                     ' The loop position is used as the grid row index, so the grid must list
                     ' the same current rows in the same order as the table.
-                    If PintaCamposErroneos(code, grdProductos, errLine, strTabla, dPrecioPromedio, dffPromValido) > 0 Then nErrores += 1
+                    If PintaCamposErroneos(code, grdProductos, errLine, strTabla, dPrecioPromedio, dDiferencia) > 0 Then nErrores += 1
                     errLine += 1
                     If PintaCamposAdvertencias(code, grdProductos, advLine, strTabla, dPrecioPromedio) > 0 Then nAdvertencia += 1
                     advLine += 1

@@ -184,14 +184,14 @@ Partial Public Class BookEventHandlers
       Try
         Dim dt As New DataTable
         Dim encontrocampo As Boolean = False
-        dt = SqlHelper.ExecuteDatatable(String.Format("select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'COM_DocumentoGeneral' and bloq.estatus = 'A' and bloq.fol_init > 0;"), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        dt = SqlHelper.ExecuteDatatable("select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'COM_DocumentoGeneral' and bloq.estatus = 'A' and bloq.fol_init > 0;", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
         Dim EstatusEncabezado As String = eBookForm.objDocumentUI.GetFieldValue("Estatus").ToString.Trim
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 AndAlso dt.Rows(0).Item("TAB_ENC").ToString.Trim() <> String.Empty Then
          encontrocampo = True
         End If
 
         If encontrocampo = True AndAlso EstatusEncabezado <> "C" Then
-        SqlHelper.ExecuteNonQuery(String.Format("update  COM_DocumentoGeneralENC set estatus = 'A' where estatus <> 'F' and num_doc > 0 and tipodedocumento = (select top(1) ID_OC from COM_Config_GeneralENC where num_doc > 0) and ordendecompra in (select ordendecompra from INV_DocumentoGeneralENC where num_doc > 0 and isnull(ordendecompra,'') <> '' and estatus<>'C')"), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        SqlHelper.ExecuteNonQuery("update  COM_DocumentoGeneralENC set estatus = 'A' where estatus <> 'F' and num_doc > 0 and tipodedocumento = (select top(1) ID_OC from COM_Config_GeneralENC where num_doc > 0) and ordendecompra in (select ordendecompra from INV_DocumentoGeneralENC where num_doc > 0 and isnull(ordendecompra,'') <> '' and estatus<>'C')", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
         End If
 
         Dim sOrdendeCompra As String = eBookForm.objDocumentUI.GetFieldValue("OrdendeCompra").ToString.Trim
@@ -222,7 +222,7 @@ Partial Public Class BookEventHandlers
         Try
             Dim sOrdendeCompra As String = eBookForm.objDocumentUI.GetFieldValue("OrdendeCompra").ToString.Trim
             If sOrdendeCompra <> String.Empty AndAlso sOrdendeCompra <> "" Then
-                Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Format("select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'COM_DocumentoGeneral' and bloq.estatus = 'A' and bloq.fol_init > 0;"), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Dim dt As DataTable = SqlHelper.ExecuteDatatable("select m.tab_enc from dbmaestra m inner join dbconf_bloq bloq on m.cve_bloq = bloq.cve_bloq where bloq.des_bloq = 'COM_DocumentoGeneral' and bloq.estatus = 'A' and bloq.fol_init > 0;", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 AndAlso dt.Rows(0).Item("TAB_ENC").ToString.Trim() <> String.Empty Then
                     Dim inumdoc As Integer = SqlHelper.ExecuteScalar(String.Format("select num_doc from COM_DocumentoGeneralENC where OrdenDeCompra = '{0}' and isnull(OrdenDeCompra,'') <> '' and Estatus <> 'C' ", sOrdendeCompra.Replace("'", "''")), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                     SqlHelper.ExecuteNonQuery(String.Format("update COM_DocumentoGeneralENC set Estatus='A', ProcesadaOC='S' where Estatus <> 'F' and num_doc > 0 and num_doc= {0}", inumdoc), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
@@ -251,7 +251,7 @@ Partial Public Class BookEventHandlers
             If Not eBookForm Is Nothing AndAlso (IsNumeric(NumDocto) And SerieNC <> "") Then
                 'Buscamos la cve bloque de generación de factura para la serie de la nota
                 Dim dt As DataTable
-                dt = SqlHelper.ExecuteDatatable(String.Format("SELECT dbMAESTRA.id, dbMAESTRA.CVE_BLOQ, dbMAESTRA.ID_DOC, dbMAESTRA.TAB_ENC, dbMAESTRA.TAB_DET FROM dbMAESTRA INNER JOIN dbCONF_BLOQ ON dbMAESTRA.CVE_BLOQ = dbCONF_BLOQ.CVE_BLOQ where dbCONF_BLOQ.des_bloq= 'EFACT_FOLIOS'"), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                dt = SqlHelper.ExecuteDatatable("SELECT dbMAESTRA.id, dbMAESTRA.CVE_BLOQ, dbMAESTRA.ID_DOC, dbMAESTRA.TAB_ENC, dbMAESTRA.TAB_DET FROM dbMAESTRA INNER JOIN dbCONF_BLOQ ON dbMAESTRA.CVE_BLOQ = dbCONF_BLOQ.CVE_BLOQ where dbCONF_BLOQ.des_bloq= 'EFACT_FOLIOS'", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
                 Dim dtFAC As DataTable
                 dtFAC = SqlHelper.ExecuteDatatable(String.Format("sELECT dbMAESTRA.id, dbMAESTRA.CVE_BLOQ, dbMAESTRA.ID_DOC, dbMAESTRA.TAB_ENC, dbMAESTRA.TAB_DET FROM DBMAESTRA WHERE dbMAESTRA.CVE_BLOQ IN (SELECT bOOKID FROM {0} WHERE SERIES = '{1}' AND ACTIVE = 1)", dt.Rows(0).Item("TAB_ENC").ToString(), SerieNC.Replace("'", "''")), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)

@@ -171,7 +171,7 @@ Partial Public Class BookEventHandlers
                                 ' First lookup: finds the header table of the active folio
                                 ' series configuration block. The second query needs this
                                 ' table name.
-                                Dim strTableTab As String = CStr(SqlHelper.ExecuteScalar(String.Format("SELECT TAB_ENC FROM DBMAESTRA WHERE CVE_BLOQ =( SELECT TOP 1 CVE_BLOQ FROM DBCONF_BLOQ WHERE DES_BLOQ='eFact_Folios' AND ESTATUS='A' )"), CONFIG.SystemConnectionString))
+                                Dim strTableTab As String = CStr(SqlHelper.ExecuteScalar("SELECT TAB_ENC FROM DBMAESTRA WHERE CVE_BLOQ =( SELECT TOP 1 CVE_BLOQ FROM DBCONF_BLOQ WHERE DES_BLOQ='eFact_Folios' AND ESTATUS='A' )", CONFIG.SystemConnectionString))
                                 If (String.IsNullOrEmpty(strTableTab)) Then Throw New Exception("No se encontro tabla seriesFolios")
 
                                 ' Second lookup: finds the header table of the book holding

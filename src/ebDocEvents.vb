@@ -82,7 +82,7 @@ Partial Public Class BookEventHandlers
                     desc__82 = Replace(eBookForm.objDocumentUI.GetFieldValue("desc__81").ToString.Trim, "'", "''")
 
                     Dim CveBloq82 As Integer
-                    CveBloq82 = SqlHelper.ExecuteScalar(String.Format("select CVE_BLOQ from dbMaestra where TAB_ENC like '%INFDES82%'").ToString, ConnectionString)
+                    CveBloq82 = SqlHelper.ExecuteScalar("select CVE_BLOQ from dbMaestra where TAB_ENC like '%INFDES82%'", ConnectionString)
                     Dim Usuario As String
                     Usuario = Replace([GLOBAL].gUsuario.Login, "'", "''")
 
@@ -256,7 +256,6 @@ Partial Public Class BookEventHandlers
 
             For i As Integer = 0 To Constantes.Count - 1
                 Parameters = Parameters.Replace(Constantes(i), String.Empty)
-                Constantes(i) = Constantes(i)
             Next
 
             If Not String.IsNullOrEmpty(Parameters.Trim()) Then

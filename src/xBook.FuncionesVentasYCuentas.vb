@@ -321,14 +321,14 @@ Partial Public Class xBook
                         ' A code with no eProduct row raises an exception here, which the catch
                         ' reports, and the lines added so far stay in the grid.
                         _Row.Item("Existencia") = _Producto.HeaderTable.Rows(0).Item("Exis_TeorU")
-                        Dim PC As Double = 0
+                        Dim PrecioPromedio As Double = 0
                         If _Producto.HeaderTable.Rows(0).Item("Exis_TeorU") > 0 Then
                             ' Average cost is cost stock over unit stock, rounded to 5 decimals:
                             ' 1000 / 3 gives 333.33333. Zero or negative unit stock leaves it at 0
                             ' so the division never runs.
-                            PC = Math.Round(_Producto.HeaderTable.Rows(0).Item("Exis_TeorC") / _Producto.HeaderTable.Rows(0).Item("Exis_TeorU"), 5)
+                            PrecioPromedio = Math.Round(_Producto.HeaderTable.Rows(0).Item("Exis_TeorC") / _Producto.HeaderTable.Rows(0).Item("Exis_TeorU"), 5)
                         End If
-                        _Row.Item("PrecioPromedio") = PC
+                        _Row.Item("PrecioPromedio") = PrecioPromedio
                         dtE.Rows.Add(_Row)
                     Next
 

@@ -274,7 +274,7 @@ Partial Public Class xBook
                                                 MsgBox(String.Format("Solo se puede regresar {0} articulos.", CantidadDisponibleADevolver.ToString))
                                                 MiCVE.CurrentRow.Cells.Item("Cantidad").Value = CantidadDisponibleADevolver
                                             Else
-                                                MsgBox(String.Format("Los artículos han sido devueltos en otro documento."))
+                                                MsgBox("Los artículos han sido devueltos en otro documento.")
                                                 Return False
                                             End If
                                         End If

@@ -238,7 +238,7 @@ Partial Public Class xBook
         If idDocumento = 0 Then 'si es un documneto nuevo
             ' New documents are expected to start as "N". Any other status needs confirmation.
             If Not _estatusDocumento = "N" Then 'intentar guardar un documento nuevo con estatus <> 'N' es necesaria validación
-                If MsgBox(String.Format("El cambio de Estatus de Documento podría afectar la integridad de la información. ¿Continuar?"), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+                If MsgBox("El cambio de Estatus de Documento podría afectar la integridad de la información. ¿Continuar?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     ' Level 1 users are accepted without ClaveCorrecta.
                     If gUsuario.Nivel <> 1 Then
                         Return ClaveCorrecta(ClientForm)
@@ -261,7 +261,7 @@ Partial Public Class xBook
             If Not dtDocumento Is Nothing AndAlso dtDocumento.Rows.Count > 0 AndAlso Not IsDBNull(dtDocumento.Rows(0)(0)) _
                 AndAlso Not dtDocumento.Rows(0)(0).ToString = _estatusDocumento Then
 
-                If MsgBox(String.Format("El cambio de Estatus de Documento podría afectar la integridad de la información. ¿Continuar?"), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+                If MsgBox("El cambio de Estatus de Documento podría afectar la integridad de la información. ¿Continuar?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     If gUsuario.Nivel <> 1 Then
                         Return ClaveCorrecta(ClientForm)
                     Else

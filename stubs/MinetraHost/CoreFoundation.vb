@@ -143,7 +143,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
 
 End Namespace
 
-Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Namespace LORVAVEX.MINETRA.CoreFoundation.eBook.DataLayer
 
     Public Class CLS_MAESTRA
         Public Property ConnectionString As String

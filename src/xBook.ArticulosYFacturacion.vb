@@ -27,17 +27,17 @@ Partial Public Class xBook
             If iTipoDocumento = doc.dtEnc.Rows(0).Item("ID_EC") Or iTipoDocumento = iIDTipoDocumento Then
                 ' The Factura <> '' condition means a blank invoice number never counts as a
                 ' duplicate.
-                Dim iNumDoc As Integer = CInt(SqlHelper.ExecuteScalar(
+                Dim iConteo As Integer = CInt(SqlHelper.ExecuteScalar(
                             String.Format(
                             "select count (*) from INV_DocumentoGeneralENC where NUM_DOC>0 and ClaveProveedor='{0}' and Factura ='{1}' and Factura<>'';",
                             Replace(clave, "'", "''"), Replace(factura, "'", "''")), CONFIG.SystemConnectionString))
-                If iNumDoc = 0 Then
+                If iConteo = 0 Then
                     rslt = True
                 Else
                     ' ExecuteScalar returns only the first row's num_doc. If several documents
                     ' already share this supplier and invoice, only that first one is compared
                     ' with the current document.
-                    Dim iNumDoc2 As Integer = CInt(SqlHelper.ExecuteScalar(
+                    Dim iNumDoc As Integer = CInt(SqlHelper.ExecuteScalar(
                             String.Format(
                             "select num_doc from INV_DocumentoGeneralENC where num_doc>0 and ClaveProveedor='{0}' and Factura ='{1}' and Factura<>'';",
                             Replace(clave, "'", "''"), Replace(factura, "'", "''")), CONFIG.SystemConnectionString))
@@ -49,7 +49,7 @@ Partial Public Class xBook
                     ' An empty txtnumdoc leaves this at 0, and the query only returns num_doc > 0,
                     ' so an unsaved document never matches. Any existing use of the invoice then
                     ' rejects it. Only the saved document that already owns the invoice passes.
-                    If numdoc_salvado_control_usuario = iNumDoc2 Then
+                    If numdoc_salvado_control_usuario = iNumDoc Then
                         rslt = True
                     Else
                         MsgBox(String.Format("Error en la captura. Ya existe el número de factura: {0} para el proveedor: {1}.", factura, clave))
@@ -88,14 +88,14 @@ Partial Public Class xBook
                     TryTabEnc = TablaMaestra.Rows(0).Item("TAB_ENC").ToString.Trim
                 End If
             End If
-            Dim iNumDoc As Integer = CInt(SqlHelper.ExecuteScalar(
+            Dim iConteo As Integer = CInt(SqlHelper.ExecuteScalar(
                             String.Format(
                             "select count (*) from {0} where NUM_DOC>0 and Descripcion='{1}' and Descripcion <> '';", TryTabEnc,
                             Replace(clave, "'", "''")), CONFIG.SystemConnectionString))
-            If iNumDoc = 0 Then
+            If iConteo = 0 Then
                 rslt = True
             Else
-                Dim iNumDoc2 As Integer = CInt(SqlHelper.ExecuteScalar(
+                Dim iNumDoc As Integer = CInt(SqlHelper.ExecuteScalar(
                             String.Format(
                             "select num_doc from {0} where num_doc>0 and Descripcion='{1}' and Descripcion <> '';", TryTabEnc,
                             Replace(clave, "'", "''")), CONFIG.SystemConnectionString))
@@ -104,7 +104,7 @@ Partial Public Class xBook
                 If ClientForm.txtnumdoc.text.trim <> String.Empty Then
                     numdoc_salvado_control_usuario = Convert.ToInt32(ClientForm.txtnumdoc.text.trim)
                 End If
-                If numdoc_salvado_control_usuario = iNumDoc2 Then
+                If numdoc_salvado_control_usuario = iNumDoc Then
                     rslt = True
                 Else
                     MsgBox(String.Format("Ya existe un articulo con el nombre: {0}", clave))
@@ -140,11 +140,11 @@ Partial Public Class xBook
                 End If
             End If
 
-            Dim iNumDoc As Integer = CInt(SqlHelper.ExecuteScalar(
+            Dim iConteo As Integer = CInt(SqlHelper.ExecuteScalar(
                             String.Format(
                             "select count (*) from {0} where NUM_DOC>0 and Clave='{1}' and Clave <> '';", TryTabEnc,
                             Replace(Clave, "'", "''")), CONFIG.SystemConnectionString))
-            If iNumDoc = 0 Then
+            If iConteo = 0 Then
                 rslt = True
             Else
                 ClientForm.objDocumentUI.ChangeHeaderControlReadOnlyProperty("Clave", True)
@@ -206,14 +206,14 @@ Partial Public Class xBook
             End If
 
             Dim SerieFactura As String = ClientForm.objDocumentUI.GetFieldValue("SerieFactura").ToString.Trim
-            Dim iNumDoc As Integer = CInt(SqlHelper.ExecuteScalar(
+            Dim iConteo As Integer = CInt(SqlHelper.ExecuteScalar(
                         String.Format(
                         "select count (*) from {0} where NUM_DOC>0 and SerieFactura='{1}' ;",
                         TablaEncabezado, Replace(SerieFactura, "'", "''")), CONFIG.SystemConnectionString))
-            If iNumDoc = 0 Then
+            If iConteo = 0 Then
                 rslt = True
             Else
-                Dim iNumDoc2 As Integer = CInt(SqlHelper.ExecuteScalar(
+                Dim iNumDoc As Integer = CInt(SqlHelper.ExecuteScalar(
                     String.Format(
                     "select num_doc from {0} where num_doc>0 and SerieFactura='{1}' ;",
                     TablaEncabezado, Replace(SerieFactura, "'", "''")), CONFIG.SystemConnectionString))
@@ -221,7 +221,7 @@ Partial Public Class xBook
                 If ClientForm.txtnumdoc.text.trim <> String.Empty Then
                     numdoc_salvado_control_usuario = Convert.ToInt32(ClientForm.txtnumdoc.text.trim)
                 End If
-                If numdoc_salvado_control_usuario = iNumDoc2 Then
+                If numdoc_salvado_control_usuario = iNumDoc Then
                     rslt = True
                 Else
                     MsgBox(String.Format("Error en la captura. Ya se ha configurado un almacen para ésta serie: {0} ", SerieFactura))

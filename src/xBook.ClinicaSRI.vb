@@ -16,10 +16,10 @@ Partial Public Class xBook
         Try
             If Book.BookHeaderXtraUserControlPrincipal.objDocumentUI IsNot Nothing Then
                 Dim RUCcapturado As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("RUC").ToString.Trim
-                Dim TiIdentificacion As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("TipoIdentificacion").ToString.Trim
+                Dim TipoIdentificacion As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("TipoIdentificacion").ToString.Trim
                 ' A blank RUC is an error only for identification type 04. A RUC that is filled in
                 ' is validated whatever the type.
-                If (Not String.IsNullOrEmpty(TiIdentificacion) AndAlso TiIdentificacion = "04") AndAlso String.IsNullOrEmpty(RUCcapturado) Then
+                If (Not String.IsNullOrEmpty(TipoIdentificacion) AndAlso TipoIdentificacion = "04") AndAlso String.IsNullOrEmpty(RUCcapturado) Then
                     MessageBox.Show("Tipo de Identificación 04, debe capturar el RUC; favor de verificar.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Return False
                 Else
@@ -172,10 +172,10 @@ Partial Public Class xBook
         Try
             If Book.BookHeaderXtraUserControlPrincipal.objDocumentUI IsNot Nothing Then
                 Dim Cedulacapturada As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("cedula").ToString.Trim
-                Dim TiIdentificacion As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("TipoIdentificacion").ToString.Trim
+                Dim TipoIdentificacion As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("TipoIdentificacion").ToString.Trim
                 ' As with the RUC, a blank cédula is an error only for type 05. A cédula that is
                 ' filled in is always checked.
-                If (Not String.IsNullOrEmpty(TiIdentificacion) AndAlso TiIdentificacion = "05") AndAlso String.IsNullOrEmpty(Cedulacapturada) Then
+                If (Not String.IsNullOrEmpty(TipoIdentificacion) AndAlso TipoIdentificacion = "05") AndAlso String.IsNullOrEmpty(Cedulacapturada) Then
                     MessageBox.Show("Tipo de Identificación 05, debe capturar la cédula; favor de verificar.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Return False
                 Else
@@ -277,8 +277,8 @@ Partial Public Class xBook
         Try
             If Book.BookHeaderXtraUserControlPrincipal.objDocumentUI IsNot Nothing Then
                 Dim capturado As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("Pasaporte").ToString.Trim
-                Dim TiIdentificacion As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("TipoIdentificacion").ToString.Trim
-                If (Not String.IsNullOrEmpty(TiIdentificacion) AndAlso TiIdentificacion = "06") AndAlso String.IsNullOrEmpty(capturado) Then
+                Dim TipoIdentificacion As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("TipoIdentificacion").ToString.Trim
+                If (Not String.IsNullOrEmpty(TipoIdentificacion) AndAlso TipoIdentificacion = "06") AndAlso String.IsNullOrEmpty(capturado) Then
                     MessageBox.Show("Tipo de Identificación 06, debe capturar el Pasaporte; favor de verificar.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Return False
                 End If

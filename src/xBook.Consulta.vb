@@ -139,7 +139,7 @@ Partial Public Class xBook
 
             If Book.BookHeaderXtraUserControlPrincipal.objDocumentUI IsNot Nothing Then
 
-                Dim clgDependiente As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("dependiente").ToString.Trim()
+                Dim Dependiente As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("dependiente").ToString.Trim()
 
                 Dim IDAfiliado As String = Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.GetFieldValue("idAfiliado").ToString.Trim()
 
@@ -147,7 +147,7 @@ Partial Public Class xBook
 
                 ' Only "N", in any case, copies the member as beneficiary. Any other value
                 ' leaves the beneficiary fields untouched.
-                If Not String.IsNullOrEmpty(clgDependiente) AndAlso clgDependiente.ToString.ToUpper = "N" Then
+                If Not String.IsNullOrEmpty(Dependiente) AndAlso Dependiente.ToUpper = "N" Then
 
                     Book.BookHeaderXtraUserControlPrincipal.objDocumentUI.WriteinHeaderField("IdBeneficiario", IDAfiliado)
 

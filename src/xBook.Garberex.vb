@@ -59,14 +59,13 @@ Partial Public Class xBook
             ' extranumericodet10: "A123" matches letter "A" with number "123". nodeorden is always
             ' compared with the whole folio.
             If empiezaConDigito Then
-                sqlString = String.Format("SELECT top(1) ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) AND (ISNULL(ENC.IsGenerated,0) = 1) AND (ISNULL(ENC.IsCancelled,0) = 0) and (ENC.nodeorden = '{2}' or DET.extranumericodet10 = '{3}')  ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), pcFolio.ToString.Replace("'", "''"))
+                sqlString = String.Format("SELECT top(1) ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) AND (ISNULL(ENC.IsGenerated,0) = 1) AND (ISNULL(ENC.IsCancelled,0) = 0) and (ENC.nodeorden = '{2}' or DET.extranumericodet10 = '{3}')  ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), pcFolio.Replace("'", "''"))
             Else
                 sqlString = String.Format("SELECT top(1) ENC.folioserie, ENC.folionumber FROM {0} ENC INNER JOIN {1} DET ON ENC.CVE_ENC = DET.CVE_ENC WHERE (ENC.NUM_DOC > 0) AND (ISNULL(ENC.IsGenerated,0) = 1) AND (ISNULL(ENC.IsCancelled,0) = 0) and ((ENC.nodeorden = '{2}') or (DET.extranumericodet10 = '{3}' AND DET.OBSERVACIONESDET10 = '{4}')) ORDER BY ENC.NUM_DOC DESC", mBook.HeaderTableName, mBook.DetailTableName, pcFolio.Replace("'", "''"), pcFolio.Substring(1).Replace("'", "''"), pcFolio.Substring(0, 1).Replace("'", "''"))
             End If
 
-            Dim dtFact As New DataTable
             ' Only generated, uncancelled invoices count, and the newest by NUM_DOC is reported.
-            dtFact = SqlHelper.ExecuteDatatable(sqlString, [GLOBAL].CONFIG.SystemConnectionString)
+            Dim dtFact As DataTable = SqlHelper.ExecuteDatatable(sqlString, [GLOBAL].CONFIG.SystemConnectionString)
 
             If dtFact.Rows.Count > 0 Then
                 MessageBox.Show(String.Format("Este folio ya está facturado en el Folio :  {0}-{1}", dtFact.Rows(0)("FolioSerie").ToString, dtFact.Rows(0)("FolioNumber").ToString))

@@ -24,9 +24,9 @@ Partial Public Class xBook
         Dim Descripcion As String = ""
         Dim Impuesto As Double = 0
         Dim ieps As Double = 0
-        Dim MiCVE As DataGridView
+        Dim dgvDetalle As DataGridView
         Dim TipoDoc As String, Documento As String
-        Dim TipoDocDev As Integer
+        Dim NumDocEntrada As Integer
         Dim IdDocDev As Integer
 
 
@@ -37,20 +37,20 @@ Partial Public Class xBook
         Dim Details As DataTable
         Dim Row As DataRow
         Dim RowAnt As DataRow
-        Dim Book As CoreFoundation.eBook.BusinessLayer.CLS_Book_Document
+        Dim objConfig As CoreFoundation.eBook.BusinessLayer.CLS_Book_Document
         Dim EntradaSalida As String
 
         Try
             ' If ClaveControl is not a DataGridView, the conversion throws, and True is
             ' returned so the edit proceeds without validation.
-            MiCVE = ClaveControl
+            dgvDetalle = ClaveControl
         Catch ex As Exception
             Return True
         End Try
         ' The INV_Config_General book supplies, in dtEnc row 0, the document-type ids (ID_SD,
         ' ID_EC, ID_ED, ID_EDI, ID_SC) compared against TipoDoc below.
-        Book = New CoreFoundation.eBook.BusinessLayer.CLS_Book_Document(New CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook("INV_Config_General"))
-        Book.SetNumDocto(1)
+        objConfig = New CoreFoundation.eBook.BusinessLayer.CLS_Book_Document(New CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook("INV_Config_General"))
+        objConfig.SetNumDocto(1)
 
         ' The document type must be captured before any code can be checked. Returning True
         ' here leaves the cell as typed. A form with no objDocumentUI goes on to the message
@@ -62,16 +62,16 @@ Partial Public Class xBook
         End If
         Try
 
-            If Not String.IsNullOrEmpty(MiCVE.CurrentRow.Cells.Item("Codigo").Value) Then
-                If MiCVE.CurrentRow.Cells.Item("Codigo").Value.ToString.Trim <> "" Then
+            If Not String.IsNullOrEmpty(dgvDetalle.CurrentRow.Cells.Item("Codigo").Value) Then
+                If dgvDetalle.CurrentRow.Cells.Item("Codigo").Value.ToString.Trim <> "" Then
 
-                    Codigo = MiCVE.CurrentRow.Cells.Item("Codigo").Value
+                    Codigo = dgvDetalle.CurrentRow.Cells.Item("Codigo").Value
                     ' Single quotes are doubled because the code is embedded inside quoted SQL
                     ' literals in every query below.
                     CodigoSql = Codigo.Replace("'", "''")
                     Try
                         ' An empty or non-numeric quantity counts as 0.
-                        CantidadCapturada = MiCVE.CurrentRow.Cells.Item("Cantidad").Value
+                        CantidadCapturada = dgvDetalle.CurrentRow.Cells.Item("Cantidad").Value
                     Catch ex As Exception
                         CantidadCapturada = 0
                     End Try
@@ -126,7 +126,7 @@ Partial Public Class xBook
                         Descripcion = SqlHelper.ExecuteScalar(sql, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                         ' The description is written before the duplicate and stock checks, so
                         ' it stays in the row even when the code is rejected.
-                        MiCVE.CurrentRow.Cells("descripcion").Value = Descripcion
+                        dgvDetalle.CurrentRow.Cells("descripcion").Value = Descripcion
                         sql = String.Format("select isnull(impuesto,0) from " & _tableNameAlmacen & " where num_doc > 0 and CLAVE = '{0}';", CodigoSql)
                         Impuesto = SqlHelper.ExecuteScalar(sql, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                         sql = String.Format("select isnull(ieps,0) from " & _tableNameAlmacen & " where num_doc > 0 and CLAVE = '{0}';", CodigoSql)
@@ -139,12 +139,12 @@ Partial Public Class xBook
                         ' COM_DocumentoGeneral header table exists or the document has no
                         ' purchase order. Otherwise the cells keep their current values.
                         If String.IsNullOrEmpty(_tableName) Then
-                            MiCVE.CurrentRow.Cells("PorcIVA").Value = Impuesto
-                            MiCVE.CurrentRow.Cells("PorcIEPS").Value = ieps
+                            dgvDetalle.CurrentRow.Cells("PorcIVA").Value = Impuesto
+                            dgvDetalle.CurrentRow.Cells("PorcIEPS").Value = ieps
                         Else
                             If _ordenDeCompra.Length = 0 Then
-                                MiCVE.CurrentRow.Cells("PorcIVA").Value = Impuesto
-                                MiCVE.CurrentRow.Cells("PorcIEPS").Value = ieps
+                                dgvDetalle.CurrentRow.Cells("PorcIVA").Value = Impuesto
+                                dgvDetalle.CurrentRow.Cells("PorcIEPS").Value = ieps
                             End If
                         End If
 
@@ -153,10 +153,10 @@ Partial Public Class xBook
                         Try
                             ' Every other row is compared, including the new-row placeholder.
                             ' Rows whose code is DBNull are skipped.
-                            For Each ROW1 As System.Windows.Forms.DataGridViewRow In MiCVE.Rows
-                                If ROW1.Index <> MiCVE.CurrentRow.Index Then
-                                    If Not IsDBNull(ROW1.Cells("Codigo").Value) Then
-                                        If ROW1.Cells("Codigo").Value = Codigo Then
+                            For Each fila As System.Windows.Forms.DataGridViewRow In dgvDetalle.Rows
+                                If fila.Index <> dgvDetalle.CurrentRow.Index Then
+                                    If Not IsDBNull(fila.Cells("Codigo").Value) Then
+                                        If fila.Cells("Codigo").Value = Codigo Then
                                             MsgBox(String.Format("Codigo de Articulo ya fue capturado : {0} ", Codigo))
                                             Return False
 
@@ -189,11 +189,11 @@ Partial Public Class xBook
                                     'Validar exitencia
                                     If CantidadCapturada > Exist_TeorU Then
                                         MessageBox.Show(String.Format("Articulo {0} su existencia en almacen es de: {1}.", Codigo, Exist_TeorU), "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                                        MiCVE.CurrentRow.Cells.Item("Cantidad").Value = Exist_TeorU
+                                        dgvDetalle.CurrentRow.Cells.Item("Cantidad").Value = Exist_TeorU
                                         ' Negative availability is shown to the user but
                                         ' written to the cell as 0.
                                         If Exist_TeorU <= 0 Then
-                                            MiCVE.CurrentRow.Cells.Item("Cantidad").Value = 0
+                                            dgvDetalle.CurrentRow.Cells.Item("Cantidad").Value = 0
                                         End If
                                         Return False
                                     Else
@@ -201,14 +201,14 @@ Partial Public Class xBook
                                         ' over units, rounded to 5 places. For example, 250
                                         ' over 10 gives 25. With no stored units the price is
                                         ' left as it is.
-                                        If Row("Exis_TeorU") > 0 Then MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("Exis_TeorC") / Row("Exis_TeorU"), 5)
+                                        If Row("Exis_TeorU") > 0 Then dgvDetalle.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("Exis_TeorC") / Row("Exis_TeorU"), 5)
                                         ' Taking the whole available quantity prices the line
                                         ' at the unrounded average, so with nothing held by
                                         ' this document the subtotal equals the stored cost.
                                         ' For example, cost 100 for 3 units gives 33.33333…,
                                         ' where the rounded 33.33333 times 3 would give 99.99999.
                                         If Exist_TeorU = CantidadCapturada AndAlso Row("Exis_TeorU") > 0 Then
-                                            MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = Row("Exis_TeorC") / Row("Exis_TeorU")
+                                            dgvDetalle.CurrentRow.Cells.Item("PrecioUnitario").Value = Row("Exis_TeorC") / Row("Exis_TeorU")
                                         End If
                                         ' Totals are recalculated only when the quantity is
                                         ' accepted.
@@ -222,16 +222,16 @@ Partial Public Class xBook
                             ' After the stock check, a return to supplier is also limited by
                             ' the entry document named in DocumentoEntrad. CInt throws on a
                             ' blank or non-numeric value, which ends in the outer Catch.
-                            IdDocDev = Book.dtEnc.Rows(0).Item("ID_SD").ToString() 'traemos cve de salida de devolucion
+                            IdDocDev = objConfig.dtEnc.Rows(0).Item("ID_SD").ToString() 'traemos cve de salida de devolucion
                             If TipoDoc = IdDocDev Then '-- Si el tipo de doc es de Devolucion a Proveedirios
-                                TipoDocDev = CInt(ClientForm.objDocumentUI.GetFieldValue("DocumentoEntrad").ToString.Trim) 'traemos el numero de documento EntradaSalida
+                                NumDocEntrada = CInt(ClientForm.objDocumentUI.GetFieldValue("DocumentoEntrad").ToString.Trim) 'traemos el numero de documento EntradaSalida
                                 'Validar que los articulos no sean mayores a la compra
                                 sql = String.Format("SELECT INV_DOCUMENTOGENERALENC.Documento, INV_DOCUMENTOGENERALDET.Codigo, INV_DOCUMENTOGENERALDET.Cantidad, " &
                                         " INV_DOCUMENTOGENERALDET.PrecioUnitario, INV_DOCUMENTOGENERALDET.SubTotal, INV_DOCUMENTOGENERALDET.num_doc" &
                                         " FROM INV_DOCUMENTOGENERALENC " &
                                         " INNER JOIN  INV_DOCUMENTOGENERALDET ON INV_DOCUMENTOGENERALENC.CVE_ENC = INV_DOCUMENTOGENERALDET.CVE_ENC " &
                                         " WHERE(INV_DOCUMENTOGENERALENC.DOCUMENTO = {0} AND INV_DOCUMENTOGENERALENC.TIPODEDOCUMENTO = {2}) " &
-                                        " and INV_DOCUMENTOGENERALDET.codigo = '{1}' ", TipoDocDev.ToString, CodigoSql, Book.dtEnc.Rows(0).Item("ID_EC")) 'traemos las salidas que hicimos
+                                        " and INV_DOCUMENTOGENERALDET.codigo = '{1}' ", NumDocEntrada.ToString, CodigoSql, objConfig.dtEnc.Rows(0).Item("ID_EC")) 'traemos las salidas que hicimos
                                 ' Only the first matching line of the source document is used
                                 ' as the received quantity.
                                 Details = SqlHelper.ExecuteDatatable(sql, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
@@ -248,7 +248,7 @@ Partial Public Class xBook
                                                             " INNER JOIN  INV_DOCUMENTOGENERALDET On INV_DOCUMENTOGENERALENC.CVE_ENC = INV_DOCUMENTOGENERALDET.CVE_ENC " &
                                                             " WHERE(INV_DOCUMENTOGENERALENC.DocumentoEntrad = {0}) " &
                                                             " And INV_DOCUMENTOGENERALDET.codigo = '{1}' and INV_DOCUMENTOGENERALENC.TipodeDocumento = {2} " &
-                                                            " and INV_DOCUMENTOGENERALENC.num_doc > 0 and INV_DOCUMENTOGENERALENC.documento <> {3} ", TipoDocDev.ToString, CodigoSql, IdDocDev.ToString, Documento)
+                                                            " and INV_DOCUMENTOGENERALENC.num_doc > 0 and INV_DOCUMENTOGENERALENC.documento <> {3} ", NumDocEntrada.ToString, CodigoSql, IdDocDev.ToString, Documento)
                                         'CacntidadDocAnt = Cifras del documento en edicion hacia la devolucion
                                         Dim tabla = SqlHelper.ExecuteDatatable(sql, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                                         If Not tabla Is Nothing Then
@@ -272,7 +272,7 @@ Partial Public Class xBook
                                         If CantidadCapturada > CantidadDisponibleADevolver Then
                                             If CantidadDisponibleADevolver > 0 Then
                                                 MsgBox(String.Format("Solo se puede regresar {0} articulos.", CantidadDisponibleADevolver.ToString))
-                                                MiCVE.CurrentRow.Cells.Item("Cantidad").Value = CantidadDisponibleADevolver
+                                                dgvDetalle.CurrentRow.Cells.Item("Cantidad").Value = CantidadDisponibleADevolver
                                             Else
                                                 MsgBox("Los artículos han sido devueltos en otro documento.")
                                                 Return False
@@ -280,7 +280,7 @@ Partial Public Class xBook
                                         End If
                                         ' The source document's price replaces the average
                                         ' cost set above, and the totals follow it.
-                                        MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("PrecioUnitario"), 5)
+                                        dgvDetalle.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("PrecioUnitario"), 5)
                                         Inventarios_ValidaTotalesDet(ClientForm, ClaveControl)
                                     Else
                                         MsgBox("El articulo no se encuentra en el documento de Entrada.")
@@ -293,16 +293,16 @@ Partial Public Class xBook
 
                         If EntradaSalida.ToUpper = "E" Then
                             ' An empty configured id becomes 0.
-                            Dim IdDocDev2 As Integer = IIf(Book.dtEnc.Rows(0).Item("ID_ED").ToString.Trim() = "", 0, Book.dtEnc.Rows(0).Item("ID_ED").ToString) 'traemos cve de entrada por devolucion
-                            Dim IdDocEnt As Integer = IIf(Book.dtEnc.Rows(0).Item("ID_EC").ToString.Trim() = "", 0, Book.dtEnc.Rows(0).Item("ID_EC").ToString)  'traemos cve de entrada 
-                            Dim IdDocSal As Integer = IIf(Book.dtEnc.Rows(0).Item("ID_EDI").ToString.Trim() = "", 0, Book.dtEnc.Rows(0).Item("ID_EDI").ToString)
+                            Dim IdDocDev2 As Integer = IIf(objConfig.dtEnc.Rows(0).Item("ID_ED").ToString.Trim() = "", 0, objConfig.dtEnc.Rows(0).Item("ID_ED").ToString) 'traemos cve de entrada por devolucion
+                            Dim IdDocEnt As Integer = IIf(objConfig.dtEnc.Rows(0).Item("ID_EC").ToString.Trim() = "", 0, objConfig.dtEnc.Rows(0).Item("ID_EC").ToString)  'traemos cve de entrada 
+                            Dim IdDocSal As Integer = IIf(objConfig.dtEnc.Rows(0).Item("ID_EDI").ToString.Trim() = "", 0, objConfig.dtEnc.Rows(0).Item("ID_EDI").ToString)
                             Dim IdDocDev3 As Integer = 14 'traemos cve de entrada sin cargo
                             Dim IdDocDev4 As Integer = 15 'traemos cve de entrada sin cargo
                             ' For an entry by return, the limit is the quantity on the
                             ' outgoing document chosen in docdevolucion, of type ID_SC.
                             If TipoDoc = IdDocDev2 Then
-                                Dim inttipodoc As Integer
-                                inttipodoc = CInt(ClientForm.objDocumentUI.GetFieldValue("docdevolucion").ToString.Trim) ' el documento qelegimos en salida docdevolucion
+                                Dim NumDocDevolucion As Integer
+                                NumDocDevolucion = CInt(ClientForm.objDocumentUI.GetFieldValue("docdevolucion").ToString.Trim) ' el documento qelegimos en salida docdevolucion
                                 'Validar que los articulos no sean mayores a la compra
                                 sql = String.Format("SELECT INV_DOCUMENTOGENERALENC.Documento, INV_DOCUMENTOGENERALDET.Codigo, INV_DOCUMENTOGENERALDET.Cantidad, " &
                                         " INV_DOCUMENTOGENERALDET.PrecioUnitario, INV_DOCUMENTOGENERALDET.SubTotal, INV_DOCUMENTOGENERALDET.num_doc" &
@@ -310,7 +310,7 @@ Partial Public Class xBook
                                         " INNER JOIN  INV_DOCUMENTOGENERALDET ON INV_DOCUMENTOGENERALENC.CVE_ENC = INV_DOCUMENTOGENERALDET.CVE_ENC " &
                                         " WHERE(INV_DOCUMENTOGENERALENC.Documento = {0}) " &
                                         " and INV_DOCUMENTOGENERALDET.codigo = '{1}' " &
-                                        " and INV_DOCUMENTOGENERALENC.TIPODEDOCUMENTO = {2}", inttipodoc.ToString, CodigoSql, Book.dtEnc.Rows(0).Item("ID_SC")) 'traemos las salidas que hicimos
+                                        " and INV_DOCUMENTOGENERALENC.TIPODEDOCUMENTO = {2}", NumDocDevolucion.ToString, CodigoSql, objConfig.dtEnc.Rows(0).Item("ID_SC")) 'traemos las salidas que hicimos
                                 Details = SqlHelper.ExecuteDatatable(sql, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                                 If Not Details Is Nothing Then
                                     If Details.Rows.Count > 0 Then
@@ -329,7 +329,7 @@ Partial Public Class xBook
                                                 " INNER JOIN  INV_DOCUMENTOGENERALDET ON INV_DOCUMENTOGENERALENC.CVE_ENC = INV_DOCUMENTOGENERALDET.CVE_ENC " &
                                                 " WHERE(INV_DOCUMENTOGENERALENC.DOCDEVOLUCION = {0}) " &
                                                 " and INV_DOCUMENTOGENERALDET.codigo = '{1}' and INV_DOCUMENTOGENERALENC.TipodeDocumento = {2} " &
-                                                " and INV_DOCUMENTOGENERALENC.num_doc > 0 and INV_DOCUMENTOGENERALENC.documento <> {3} ", inttipodoc.ToString, CodigoSql.ToString, IdDocDev2.ToString, Documento.ToString)
+                                                " and INV_DOCUMENTOGENERALENC.num_doc > 0 and INV_DOCUMENTOGENERALENC.documento <> {3} ", NumDocDevolucion.ToString, CodigoSql, IdDocDev2.ToString, Documento.ToString)
                                         'CacntidadDocAnt = Cifras del documento en edicion hacia la devolucion
                                         Dim tabla = SqlHelper.ExecuteDatatable(sql, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
@@ -353,9 +353,9 @@ Partial Public Class xBook
                                         If CantidadCapturada > CantidadDisponibleADevolver Then
 
                                             MsgBox(String.Format("Solo se puede regresar {0} articulos.", CantidadDisponibleADevolver.ToString))
-                                            MiCVE.CurrentRow.Cells.Item("Cantidad").Value = CantidadDisponibleADevolver
+                                            dgvDetalle.CurrentRow.Cells.Item("Cantidad").Value = CantidadDisponibleADevolver
                                         End If
-                                        MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("PrecioUnitario"), 5)
+                                        dgvDetalle.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("PrecioUnitario"), 5)
                                     Else
                                         MsgBox("El articulo no se encuentra en el documento de Salida.")
                                         Return False
@@ -370,9 +370,9 @@ Partial Public Class xBook
                                 Dim precio As Double = 0.0
                                 If Not Details Is Nothing Then
                                     If Details.Rows.Count > 0 Then
-                                        If MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value.ToString().Trim() = "" Then
+                                        If dgvDetalle.CurrentRow.Cells.Item("PrecioUnitario").Value.ToString().Trim() = "" Then
                                             precio = Details.Rows(0).Item(0).ToString()
-                                            MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = precio
+                                            dgvDetalle.CurrentRow.Cells.Item("PrecioUnitario").Value = precio
                                         End If
                                     Else
                                         Return False
@@ -383,8 +383,8 @@ Partial Public Class xBook
                             ' For these two types, the source document is of type 13, chosen
                             ' in docdevolucion.
                             If TipoDoc = IdDocDev3 Or TipoDoc = IdDocDev4 Then 'traemos cve de entrada sin cargo
-                                Dim inttipodoc2 As Integer
-                                inttipodoc2 = CInt(ClientForm.objDocumentUI.GetFieldValue("docdevolucion").ToString.Trim) ' el documento qelegimos en salida docdevolucion
+                                Dim NumDocDevolucion As Integer
+                                NumDocDevolucion = CInt(ClientForm.objDocumentUI.GetFieldValue("docdevolucion").ToString.Trim) ' el documento qelegimos en salida docdevolucion
                                 'Validar que los articulos no sean mayores a la compra
                                 sql = String.Format("SELECT INV_DOCUMENTOGENERALENC.Documento, INV_DOCUMENTOGENERALDET.Codigo, INV_DOCUMENTOGENERALDET.Cantidad, " &
                                         " INV_DOCUMENTOGENERALDET.PrecioUnitario, INV_DOCUMENTOGENERALDET.SubTotal, INV_DOCUMENTOGENERALDET.num_doc" &
@@ -392,7 +392,7 @@ Partial Public Class xBook
                                         " INNER JOIN  INV_DOCUMENTOGENERALDET ON INV_DOCUMENTOGENERALENC.CVE_ENC = INV_DOCUMENTOGENERALDET.CVE_ENC " &
                                         " WHERE(INV_DOCUMENTOGENERALENC.Documento = {0}) " &
                                         " and INV_DOCUMENTOGENERALDET.codigo = '{1}' " &
-                                        " and INV_DOCUMENTOGENERALENC.TIPODEDOCUMENTO = {2}", inttipodoc2.ToString, CodigoSql, "13") 'traemos las salidas que hicimos
+                                        " and INV_DOCUMENTOGENERALENC.TIPODEDOCUMENTO = {2}", NumDocDevolucion.ToString, CodigoSql, "13") 'traemos las salidas que hicimos
                                 Details = SqlHelper.ExecuteDatatable(sql, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                                 If Not Details Is Nothing Then
                                     If Details.Rows.Count > 0 Then
@@ -409,7 +409,7 @@ Partial Public Class xBook
                                                 " INNER JOIN  INV_DOCUMENTOGENERALDET ON INV_DOCUMENTOGENERALENC.CVE_ENC = INV_DOCUMENTOGENERALDET.CVE_ENC " &
                                                 " WHERE(INV_DOCUMENTOGENERALENC.DOCDEVOLUCION = {0}) " &
                                                 " and INV_DOCUMENTOGENERALDET.codigo = '{1}' and INV_DOCUMENTOGENERALENC.TipodeDocumento in ({2}) " &
-                                                " and INV_DOCUMENTOGENERALENC.num_doc > 0 and INV_DOCUMENTOGENERALENC.documento <> {3} ", inttipodoc2.ToString, CodigoSql.ToString, IdDocDev3 & "," & IdDocDev4, Documento.ToString)
+                                                " and INV_DOCUMENTOGENERALENC.num_doc > 0 and INV_DOCUMENTOGENERALENC.documento <> {3} ", NumDocDevolucion.ToString, CodigoSql, IdDocDev3 & "," & IdDocDev4, Documento.ToString)
                                         'CacntidadDocAnt = Cifras del documento en edicion hacia la devolucion
                                         Dim tabla = SqlHelper.ExecuteDatatable(sql, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                                         If Not tabla Is Nothing Then
@@ -428,11 +428,11 @@ Partial Public Class xBook
                                         CantidadDisponibleADevolver = CantidadEntrada - CantidadSalAnt
                                         If CantidadCapturada > CantidadDisponibleADevolver Then
                                             MsgBox(String.Format("Solo se puede regresar {0} articulos.", CantidadDisponibleADevolver.ToString))
-                                            MiCVE.CurrentRow.Cells.Item("Cantidad").Value = CantidadDisponibleADevolver
+                                            dgvDetalle.CurrentRow.Cells.Item("Cantidad").Value = CantidadDisponibleADevolver
                                         End If
                                         ' The price is taken from the source line, rounded to
                                         ' 5 places.
-                                        MiCVE.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("PrecioUnitario"), 5)
+                                        dgvDetalle.CurrentRow.Cells.Item("PrecioUnitario").Value = Math.Round(Row("PrecioUnitario"), 5)
                                     Else
                                         MsgBox("El articulo no se encuentra en el documento de Salida.")
                                         Return False

@@ -18,15 +18,15 @@ Partial Public Class xBook
 
         Try
 
-            Dim oStockManagerDS As DataGridView
+            Dim dgvDetalle As DataGridView
             Try
                 ' A control that is not a DataGridView is accepted without any recalculation.
-                oStockManagerDS = CType(ClaveControl, DataGridView)
+                dgvDetalle = CType(ClaveControl, DataGridView)
             Catch ex As Exception
                 Return True
             End Try
 
-            If (Convert.ToString(oStockManagerDS.CurrentRow.Cells("Cantidad").Value).Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Cantidad").Value)) AndAlso (Convert.ToString(oStockManagerDS.CurrentRow.Cells("Codigo").Value).Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Codigo").Value)) Then
+            If (Convert.ToString(dgvDetalle.CurrentRow.Cells("Cantidad").Value).Trim <> "" AndAlso Not IsDBNull(dgvDetalle.CurrentRow.Cells("Cantidad").Value)) AndAlso (Convert.ToString(dgvDetalle.CurrentRow.Cells("Codigo").Value).Trim <> "" AndAlso Not IsDBNull(dgvDetalle.CurrentRow.Cells("Codigo").Value)) Then
 
                 'Si existe UnidadSalida en el row actual, validarla
 
@@ -69,14 +69,14 @@ Partial Public Class xBook
                 vIVaPorc = 0
                 vIEPSPorc = 0
 
-                If (Convert.ToString(oStockManagerDS.CurrentRow.Cells("Cantidad").Value).Trim <> "" AndAlso Convert.ToString(oStockManagerDS.CurrentRow.Cells("PrecioUnitario").Value).Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Cantidad").Value) AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("PrecioUnitario").Value)) AndAlso (Convert.ToString(oStockManagerDS.CurrentRow.Cells("Codigo").Value).Trim <> "" AndAlso Not IsDBNull(oStockManagerDS.CurrentRow.Cells("Codigo").Value)) Then
+                If (Convert.ToString(dgvDetalle.CurrentRow.Cells("Cantidad").Value).Trim <> "" AndAlso Convert.ToString(dgvDetalle.CurrentRow.Cells("PrecioUnitario").Value).Trim <> "" AndAlso Not IsDBNull(dgvDetalle.CurrentRow.Cells("Cantidad").Value) AndAlso Not IsDBNull(dgvDetalle.CurrentRow.Cells("PrecioUnitario").Value)) AndAlso (Convert.ToString(dgvDetalle.CurrentRow.Cells("Codigo").Value).Trim <> "" AndAlso Not IsDBNull(dgvDetalle.CurrentRow.Cells("Codigo").Value)) Then
 
                     If Not Inventarios_ValidaPrecioU(ClientForm, ClaveControl) Then
                         Return False
                     End If
 
-                    vCantidad = oStockManagerDS.CurrentRow.Cells("Cantidad").Value
-                    vPrecioU = oStockManagerDS.CurrentRow.Cells("PrecioUnitario").Value
+                    vCantidad = dgvDetalle.CurrentRow.Cells("Cantidad").Value
+                    vPrecioU = dgvDetalle.CurrentRow.Cells("PrecioUnitario").Value
                     Dim vTipoIVA As String = ClientForm.objDocumentUI.GetFieldValue("TipodeIVA").ToString.Trim
 
                     Try
@@ -94,14 +94,14 @@ Partial Public Class xBook
                     End Try
 
                     vCanxPrecio = vCantidad * vPrecioU
-                    oStockManagerDS.CurrentRow.Cells("SubTotal").Value = Math.Round(vCanxPrecio, 5)
+                    dgvDetalle.CurrentRow.Cells("SubTotal").Value = Math.Round(vCanxPrecio, 5)
 
                     vIEPSPorc = 0
-                    If Not IsDBNull(oStockManagerDS.CurrentRow.Cells("PorcIVA").Value) Then
-                        vIVaPorc = oStockManagerDS.CurrentRow.Cells("PorcIVA").Value
+                    If Not IsDBNull(dgvDetalle.CurrentRow.Cells("PorcIVA").Value) Then
+                        vIVaPorc = dgvDetalle.CurrentRow.Cells("PorcIVA").Value
                     End If
-                    If Not IsDBNull(oStockManagerDS.CurrentRow.Cells("PorcIEPS").Value) Then
-                        vIEPSPorc = oStockManagerDS.CurrentRow.Cells("PorcIEPS").Value
+                    If Not IsDBNull(dgvDetalle.CurrentRow.Cells("PorcIEPS").Value) Then
+                        vIEPSPorc = dgvDetalle.CurrentRow.Cells("PorcIEPS").Value
                     End If
                     ' For example, quantity 3 at price 10 with PorcIVA 16 gives SubTotal 30 and
                     ' ValorIVA 4.8.
@@ -110,8 +110,8 @@ Partial Public Class xBook
 
                     ' The line values must be written before the loop below, because the loop
                     ' reads every row, including this one.
-                    oStockManagerDS.CurrentRow.Cells("ValorIVA").Value = vIVADet
-                    oStockManagerDS.CurrentRow.Cells("ValorIEPS").Value = vIEPSDet
+                    dgvDetalle.CurrentRow.Cells("ValorIVA").Value = vIVADet
+                    dgvDetalle.CurrentRow.Cells("ValorIEPS").Value = vIEPSDet
 
                     ' These are reused as per-row values in the loop, so they must start at zero.
                     vSubTotal = 0
@@ -121,7 +121,7 @@ Partial Public Class xBook
 
                     ' The totals are rebuilt from every row on each call. A cell that is empty or
                     ' cannot be converted counts as zero.
-                    For Each row As DataGridViewRow In oStockManagerDS.Rows
+                    For Each row As DataGridViewRow In dgvDetalle.Rows
                         Try
                             vSubTotal = row.Cells("SubTotal").Value
                         Catch ex As Exception

@@ -1,4 +1,4 @@
--- The tables that the plug-in's jobs read and write, in plain types (SQL Server DDL that also
+-- The tables that the plug-in's rules, functions and handlers read and write, in plain types (SQL Server DDL that also
 -- loads into SQLite), and the book registry: DBCONF_BLOQ names each book, DBMAESTRA maps it to
 -- its header (TAB_ENC) and detail (TAB_DET) tables. id = CVE_BLOQ in every registry row.
 

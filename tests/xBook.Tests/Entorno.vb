@@ -3,7 +3,7 @@ Imports LORVAVEX.PROCNASA.DataAccess
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>What the host does around a job: a database made from db/schema.sql plus the test's
+''' <summary>What the host does around a rule, function or handler: a database made from db/schema.sql plus the test's
 ''' rows, the document open in the host's form, and the dialogs answered.</summary>
 Public Module Entorno
 
